@@ -200,7 +200,7 @@ Partial Public Class ExplorerColWrapper
 
                     If xmlProfile.SelectSingleNode("//Profile").InnerText = "" Or xmlProfile.SelectSingleNode("//Profile").InnerText = Nothing Then
                         ZalmeniaButtonNavigator = xmlDoc1.SelectNodes("//outlookProfiles/profile")
-                        Return True
+                        Exit Try
                     End If
                     strProfile = xmlProfile.SelectSingleNode("//Profile").InnerText
                     If strProfile = Nothing Or strProfile = "" Then
@@ -355,7 +355,8 @@ Partial Public Class ExplorerColWrapper
             End If
 
             'Getting entry id from the selected item, second half
-            Eid = CurrentExplorer.Selection.Item(1).EntryID.ToString.Substring((Eid.Length / 2))
+            Eid = CurrentExplorer.Selection.Item(1).EntryID.ToString
+            Eid = Eid.Substring((Eid.Length / 2))
 
             Dim checkFlad As String = ""
             Dim strChkUrl As String = ""

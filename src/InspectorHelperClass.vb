@@ -20,8 +20,6 @@ Public Class InspectorHelperClass
             'Create a wrapper for the current Inspector object.
             Dim myWrap As New InspectorWrapper
             On Error Resume Next
-            'Add the Inspector object to the Inspector property.
-            myWrap.Inspector = Inspector
             'Get a reference to the item currently being inspected.
             Dim itmTemp As Object = Inspector.CurrentItem
             'Store the current item in the MailItem as appropriate.
@@ -30,6 +28,8 @@ Public Class InspectorHelperClass
                 myWrap.MailItem = itmTemp
             End If
             itmTemp = Nothing
+            'Add the Inspector object to the Inspector property.
+            myWrap.Inspector = Inspector
 
             'Remove the leftover CommandBar.
             If intID = 0 Then

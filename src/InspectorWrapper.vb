@@ -280,7 +280,7 @@ Partial Public Class InspectorWrapper
             If Not File.Exists(CUAppDATA + "\Zalmenia\zalmenia_config.xml") Then
                 My.Computer.FileSystem.CopyFile(AppPath & "zalmenia_config.xml", CUAppDATA + "\Zalmenia\zalmenia_config.xml", True)
                 MsgBox("Technical problem occured. " & vbNewLine & "Outlook is closing. Please open it again.", 16, "Zalmenia Inc")
-                Globals.ThisAddIn.Application.Quit()
+                CType(Globals.ThisAddIn.Application, Outlook._Application).Quit()
                 Exit Function
             End If
 
@@ -306,9 +306,9 @@ Partial Public Class InspectorWrapper
                             strUrl = strurrlXml.Substring(7, strurrlXml.Length - 7)
                         End If
 
-                        uname = Decrypt(XmlDoc.SelectSingleNode("//user").InnerText, "<config-key>")
-                        pkey = Decrypt(XmlDoc.SelectSingleNode("//Password").InnerText, "<config-key>")
-                        cmpcd = Decrypt(XmlDoc.SelectSingleNode("//CompanyID").InnerText, "<config-key>")
+                        uname = Decrypt(XmlDoc.SelectSingleNode("//user").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
+                        pkey = Decrypt(XmlDoc.SelectSingleNode("//Password").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
+                        cmpcd = Decrypt(XmlDoc.SelectSingleNode("//CompanyID").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
                         FrameWidth = XmlDoc.SelectSingleNode("//FrameWidth").InnerText
                         PHeight = XmlDoc.SelectSingleNode("//PopupHeight").InnerText
                         PWidth = XmlDoc.SelectSingleNode("//PopupWidth").InnerText
@@ -317,7 +317,7 @@ Partial Public Class InspectorWrapper
                     End Try
                     If XmlDoc.SelectSingleNode("//Profile").InnerText = "" Or XmlDoc.SelectSingleNode("//Profile").InnerText = Nothing Then
                         ZalmeniaButtonNavigator = cDoc.SelectNodes("//outlookProfiles/profile")
-                        Return True
+                        Exit Try
                     Else
                         profileName = XmlDoc.SelectSingleNode("//Profile").InnerText
                         If profileName = Nothing Or profileName = "" Then

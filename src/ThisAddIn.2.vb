@@ -11,7 +11,7 @@ Imports Microsoft.VisualStudio.Tools.Applications.Runtime
 <StartupObjectAttribute(0), _
  System.Runtime.InteropServices.ComVisible(False), _
  System.Security.Permissions.PermissionSet(System.Security.Permissions.SecurityAction.Demand, Name:="FullTrust")> _
-Public NotInheritable Class ThisAddIn
+Partial Public NotInheritable Class ThisAddIn
     Inherits Microsoft.Office.Tools.AddIn
     Implements IStartup
 
@@ -150,6 +150,7 @@ Public NotInheritable Class ThisAddIn
                     My.Computer.FileSystem.CopyFile(AppPath & "zalmenia_config.xml", CUAppDATA & "\Zalmenia\zalmenia_config.xml")
                 End If
             End If
+            Addtrace("Add in started")
             ' This runs last. If any step above throws, the wrapper stays Nothing and the add-in
             ' keeps loading after the warning.
             myApplicationWrapper = New ApplicationWrapper
@@ -161,6 +162,7 @@ Public NotInheritable Class ThisAddIn
     End Sub
 
     Private Sub ThisAddIn_Shutdown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shutdown
+        Addtrace("Add in Ended")
         If My.Computer.FileSystem.DirectoryExists(My.Computer.FileSystem.SpecialDirectories.Temp & "\Zalmenia") Then
             My.Computer.FileSystem.DeleteDirectory(My.Computer.FileSystem.SpecialDirectories.Temp & "\Zalmenia", FileIO.DeleteDirectoryOption.DeleteAllContents)
         End If

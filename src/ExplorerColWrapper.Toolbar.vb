@@ -1,0 +1,49 @@
+Imports Microsoft.Office.Core
+
+Partial Public Class ExplorerColWrapper
+
+    ''' <summary>
+    ''' Adds the temporary "Zalmenia Inc." bar to the main window: a pop-up with Options, About and
+    ''' the profiles, then the action buttons of the chosen profile.
+    ''' </summary>
+    Private Sub CreateToolbar()
+        ZalmeniaBar = CurrentExplorer.CommandBars.Add(strZalmeNia, MsoBarPosition.msoBarTop, False, True)
+        OptionDropDown = ZalmeniaBar.Controls.Add(MsoControlType.msoControlPopup, , , , True)
+        OptionDropDown.Caption = "Zalmenia"
+        customizeBtn = OptionDropDown.Controls.Add(MsoControlType.msoControlButton, , , , True)
+        customizeBtn.Caption = "Options"
+        AddHandler customizeBtn.Click, AddressOf OptionButton_Click
+        Shwabtbtn = OptionDropDown.Controls.Add(MsoControlType.msoControlButton, , , , True)
+        Shwabtbtn.Caption = "About"
+        AddHandler Shwabtbtn.Click, AddressOf showabout
+        profileButtons = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
+        myActionsButtons = AddActionButtons(ZalmeniaBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClick)
+        ZalmeniaBar.Visible = True
+    End Sub
+
+    Private Sub ProfileButton_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+        CreateProfileBar(Ctrl.Caption)
+    End Sub
+
+    ''' <summary>
+    ''' Replaces the action buttons with those of the list.
+    ''' </summary>
+    Private Sub GenerateProfileButtons(ByVal buttons As System.Xml.XmlNodeList)
+        For Each btn As CommandBarButton In myActionsButtons
+            btn.Delete()
+        Next
+        myActionsButtons = AddActionButtons(ZalmeniaBar, buttons, AddressOf ActionButtonClick)
+    End Sub
+
+    ''' <summary>
+    ''' Removes what CreateToolbar made, so that it can build the bar again.
+    ''' </summary>
+    Private Function RemoveButtons() As Boolean
+        ZalmeniaBar.Delete()
+        Return True
+    End Function
+
+    Private Sub RemoveToolbar()
+        RemoveButtons()
+    End Sub
+End Class
