@@ -11,7 +11,7 @@ Imports Outlook = Microsoft.Office.Interop.Outlook
 Public Module Start
 
     Public OutlookApp As Outlook.Application
-    Private addIn As LanteRa.ThisAddIn
+    Public AddIn As LanteRa.ThisAddIn
 
     ''' <summary>The runtime's services: the host item provider hands out the Outlook Application.</summary>
     Private Class Runtime
@@ -52,10 +52,10 @@ Public Module Start
         OutlookApp = New Outlook.Application()
         OutlookApp.Session.Logon(mailbox)
         OutlookApp.Explorers.Add(OutlookApp.Session.Folders(0)).Display()
-        addIn = New LanteRa.ThisAddIn(New Runtime())
-        addIn.Initialize()
-        addIn.FinishInitialization()
-        addIn.InitializeDataBindings()
+        AddIn = New LanteRa.ThisAddIn(New Runtime())
+        AddIn.Initialize()
+        AddIn.FinishInitialization()
+        AddIn.InitializeDataBindings()
         OutlookApp.RaiseStartup()
     End Sub
 
@@ -91,7 +91,7 @@ Public Module Start
                     If control Is Nothing Then Console.WriteLine("no entry " & arg) Else control.Execute()
                 Case "quit"
                     CType(OutlookApp, Outlook._Application).Quit()
-                    addIn.OnShutdown()
+                    AddIn.OnShutdown()
                     System.Windows.Forms.Application.ExitThread()
                     Return
                 Case Else

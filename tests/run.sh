@@ -1,0 +1,17 @@
+#!/bin/bash
+# Builds everything and runs every test under Mono and Xvfb, each run with its own scratch
+# ApplicationData and temp folders; ends with the line "N passed, N failed".
+cd "$(dirname "$0")/.."
+dotnet build LanteRa.slnx -c Release -nologo -v q || exit 1
+scratch=$(mktemp -d)
+mkdir -p "$scratch/config" "$scratch/tmp"
+export MONO_IOMAP=all MONO_BROWSER_ENGINE=webkit XDG_CONFIG_HOME="$scratch/config" TMPDIR="$scratch/tmp"
+unset http_proxy
+xvfb-run -a mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
+  tests/LanteRa.Tests/bin/Release/net48/LanteRa.Tests.dll -noshadow -xml "$scratch/result.xml"
+status=$?
+passed=$(grep -o 'passed="[0-9]*"' "$scratch/result.xml" 2>/dev/null | head -1 | tr -dc 0-9)
+failed=$(grep -o 'failed="[0-9]*"' "$scratch/result.xml" 2>/dev/null | head -1 | tr -dc 0-9)
+[ -z "$passed$failed" ] && status=1
+echo "${passed:-0} passed, ${failed:-1} failed"
+exit $status
