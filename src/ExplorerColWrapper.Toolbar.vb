@@ -7,14 +7,8 @@ Partial Public Class ExplorerColWrapper
     ''' the profiles, then the action buttons of the chosen profile.
     ''' </summary>
     Private Sub CreateToolbar()
-        ZalmeniaBar = CurrentExplorer.CommandBars.Add(strZalmeNia, MsoBarPosition.msoBarTop, False, True)
-        OptionDropDown = ZalmeniaBar.Controls.Add(MsoControlType.msoControlPopup, , , , True)
-        OptionDropDown.Caption = "Zalmenia"
-        customizeBtn = OptionDropDown.Controls.Add(MsoControlType.msoControlButton, , , , True)
-        customizeBtn.Caption = "Options"
+        ZalmeniaBar = AddZalmeniaBar(CurrentExplorer.CommandBars, strZalmeNia, OptionDropDown, customizeBtn, Shwabtbtn)
         AddHandler customizeBtn.Click, AddressOf OptionButton_Click
-        Shwabtbtn = OptionDropDown.Controls.Add(MsoControlType.msoControlButton, , , , True)
-        Shwabtbtn.Caption = "About"
         AddHandler Shwabtbtn.Click, AddressOf showabout
         profileButtons = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
         myActionsButtons = AddActionButtons(ZalmeniaBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClick)

@@ -8,14 +8,8 @@ Partial Public Class InspectorWrapper
     ''' </summary>
     Private Sub CreateToolbarForReadMail(ByVal insp As Microsoft.Office.Interop.Outlook.Inspector)
         If Not ReadXml() Then Exit Sub
-        tempComandBar = insp.CommandBars.Add(strZalmeNia, MsoBarPosition.msoBarTop, False, True)
-        OptionDropDown = tempComandBar.Controls.Add(MsoControlType.msoControlPopup, , , , True)
-        OptionDropDown.Caption = "Zalmenia"
-        customizeBtn1 = OptionDropDown.Controls.Add(MsoControlType.msoControlButton, , , , True)
-        customizeBtn1.Caption = "Options"
+        tempComandBar = AddZalmeniaBar(insp.CommandBars, strZalmeNia, OptionDropDown, customizeBtn1, Shwabtbtn)
         AddHandler customizeBtn1.Click, AddressOf OptionButton_Click
-        Shwabtbtn = OptionDropDown.Controls.Add(MsoControlType.msoControlButton, , , , True)
-        Shwabtbtn.Caption = "About"
         AddHandler Shwabtbtn.Click, AddressOf showabout
         profileButtons1 = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
         myActionsButtons1 = AddActionButtons(tempComandBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClickIns)

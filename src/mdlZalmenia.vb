@@ -102,6 +102,21 @@ Public Module mdlZalmenia
     End Function
 
     ''' <summary>
+    ''' Adds the temporary bar of that name to a window's bars, with a pop-up holding the Options
+    ''' and About entries.
+    ''' </summary>
+    Friend Function AddZalmeniaBar(ByVal bars As CommandBars, ByVal name As String, ByRef popup As CommandBarPopup, ByRef options As CommandBarButton, ByRef about As CommandBarButton) As CommandBar
+        Dim bar As CommandBar = bars.Add(name, MsoBarPosition.msoBarTop, False, True)
+        popup = bar.Controls.Add(MsoControlType.msoControlPopup, , , , True)
+        popup.Caption = "Zalmenia"
+        options = popup.Controls.Add(MsoControlType.msoControlButton, , , , True)
+        options.Caption = "Options"
+        about = popup.Controls.Add(MsoControlType.msoControlButton, , , , True)
+        about.Caption = "About"
+        Return bar
+    End Function
+
+    ''' <summary>
     ''' Adds to the bar's pop-up one entry per profile of zalmenia_config.xml, named after the
     ''' profile (its second attribute).
     ''' </summary>

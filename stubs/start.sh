@@ -11,7 +11,8 @@ work=$(mktemp -d)
 cp -r stubs/Start/mailbox "$work/mailbox"
 cp -r stubs/Server/data "$work/server"
 mono stubs/Server/bin/Release/net48/ZalmeniaServer.exe "$port" "$work/server" &
-trap 'kill $! 2>/dev/null' EXIT
+server=$!
+trap 'kill $server 2>/dev/null' EXIT
 export MONO_IOMAP=all MONO_BROWSER_ENGINE=webkit http_proxy=http://127.0.0.1:$port
 echo "In Options type: Zalmenia URL 127.0.0.1:$port, user name demo, password demo123, company ID ZA01"
 if [ -z "$DISPLAY" ]; then xvfb="xvfb-run -a"; fi
