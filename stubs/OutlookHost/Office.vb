@@ -82,7 +82,6 @@ Namespace Microsoft.Office.Core
         Public Property Caption As String = "" Implements _CommandBarButton.Caption
         Public Property Tag As String = "" Implements _CommandBarButton.Tag
         Public Property Enabled As Boolean = True Implements _CommandBarButton.Enabled
-        Public Visible As Boolean = True
 
         Public Sub Delete()
             owner.list.Remove(Me)

@@ -17,13 +17,10 @@ Namespace Microsoft.Office.Interop.Outlook
         olOriginator = 0
         olTo = 1
         olCC = 2
-        olBCC = 3
     End Enum
 
     Public Enum OlEditorType
-        olEditorText = 1
         olEditorHTML = 2
-        olEditorRTF = 3
         olEditorWord = 4
     End Enum
 
@@ -63,7 +60,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 windows = New List(Of Window)
                 Session = New [NameSpace](Me)
                 Explorers = New Explorers(Me)
-                Inspectors = New Inspectors(Me)
+                Inspectors = New Inspectors()
             Else
                 ' A second Outlook.Application reaches the running Outlook, as on Windows.
                 windows = running.windows
@@ -292,12 +289,8 @@ Namespace Microsoft.Office.Interop.Outlook
             Next
         End Sub
 
-        ''' <summary>Writes the item to its folder on disk; a new item goes to Drafts.</summary>
+        ''' <summary>Writes the item to its folder on disk.</summary>
         Public Sub Save()
-            If Folder Is Nothing Then
-                Session.AddItem("Drafts", Me)
-                Return
-            End If
             File.WriteAllText(Path.Combine(Folder, "mail.txt"), "MessageClass: " & MessageClass & vbCrLf & "EntryID: " & EntryID & vbCrLf &
                 "Subject: " & Subject & vbCrLf & "To: " & [To] & vbCrLf & "ReceivedTime: " & ReceivedTime.ToString("s") & vbCrLf & vbCrLf &
                 If(HTMLBody <> "", HTMLBody, Body))
@@ -349,13 +342,7 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class Inspectors
         Inherits HostList(Of Inspector)
 
-        Private ReadOnly app As Application
-
         Public Event NewInspector(ByVal Inspector As Inspector)
-
-        Friend Sub New(ByVal app As Application)
-            Me.app = app
-        End Sub
 
         Public Function Add(ByVal Item As Object) As Inspector
             Dim inspector As Inspector = Item.GetInspector()

@@ -12,6 +12,8 @@ Public Module Start
 
     Public OutlookApp As Outlook.Application
     Public AddIn As LanteRa.ThisAddIn
+    ' Where the commands print what they show.
+    Public Output As IO.TextWriter = Console.Out
 
     ''' <summary>The runtime's services: the host item provider hands out the Outlook Application.</summary>
     Private Class Runtime
@@ -69,7 +71,7 @@ Public Module Start
                 Case "list"
                     For i As Integer = 1 To explorer.CurrentFolder.Items.Count
                         Dim item As Outlook.MailItem = explorer.CurrentFolder.Items.Item(i)
-                        Console.WriteLine("  " & i & ". " & item.Subject & " - " & item.SenderName & " [" & item.MessageClass & ", " & item.Attachments.Count & " attachments]")
+                        Output.WriteLine("  " & i & ". " & item.Subject & " - " & item.SenderName & " [" & item.MessageClass & ", " & item.Attachments.Count & " attachments]")
                     Next
                 Case "select"
                     explorer.ClearSelection()
@@ -88,18 +90,18 @@ Public Module Start
                     OutlookApp.Explorers.Add(explorer.CurrentFolder).Display()
                 Case "click"
                     Dim control As CommandBarControl = Find(OutlookApp.ActiveWindow().CommandBars("Zalmenia Inc.").Controls, arg)
-                    If control Is Nothing Then Console.WriteLine("no entry " & arg) Else control.Execute()
+                    If control Is Nothing Then Output.WriteLine("no entry " & arg) Else control.Execute()
                 Case "quit"
                     CType(OutlookApp, Outlook._Application).Quit()
                     AddIn.OnShutdown()
                     System.Windows.Forms.Application.ExitThread()
                     Return
                 Case Else
-                    Console.WriteLine("commands: list, select N, folder NAME, open N, close (the active window), window, click CAPTION, quit")
+                    Output.WriteLine("commands: list, select N, folder NAME, open N, close (the active window), window, click CAPTION, quit")
             End Select
         Catch ex As Exception
             ' Outlook swallows what a handler throws; here it is shown.
-            Console.WriteLine("exception: " & ex.ToString())
+            Output.WriteLine("exception: " & ex.ToString())
         End Try
         Show()
     End Sub
@@ -118,23 +120,23 @@ Public Module Start
     Private Sub Show()
         Dim window As Object = OutlookApp.ActiveWindow()
         If TypeOf window Is Outlook.Explorer Then
-            Console.WriteLine("Main window " & (OutlookApp.Explorers.Cast(Of Object)().ToList().IndexOf(window) + 1) & " of " & OutlookApp.Explorers.Count & ": " & window.CurrentFolder.Name & ", " & window.Selection.Count & " selected")
+            Output.WriteLine("Main window " & (OutlookApp.Explorers.Cast(Of Object)().ToList().IndexOf(window) + 1) & " of " & OutlookApp.Explorers.Count & ": " & window.CurrentFolder.Name & ", " & window.Selection.Count & " selected")
         ElseIf window IsNot Nothing Then
-            Console.WriteLine("Mail window: " & window.CurrentItem.Subject)
+            Output.WriteLine("Mail window: " & window.CurrentItem.Subject)
         End If
         Dim bar As CommandBar = Nothing
         If window IsNot Nothing Then bar = window.CommandBars("Zalmenia Inc.")
         If bar Is Nothing Then
-            Console.WriteLine("  (no Zalmenia Inc. bar)")
+            Output.WriteLine("  (no Zalmenia Inc. bar)")
         Else
             Print(bar.Controls, "  ")
         End If
-        Console.Write("> ")
+        Output.Write("> ")
     End Sub
 
     Private Sub Print(ByVal controls As CommandBarControls, ByVal indent As String)
         For Each control As CommandBarControl In controls
-            Console.WriteLine(indent & control.Caption & If(control.Enabled, "", " (disabled)"))
+            Output.WriteLine(indent & control.Caption & If(control.Enabled, "", " (disabled)"))
             If TypeOf control Is CommandBarPopup Then Print(CType(control, CommandBarPopup).Controls, indent & "    ")
         Next
     End Sub

@@ -82,12 +82,11 @@ Public Class Host
     Public Function Run(ByVal command As String, Optional ByVal answer As Func(Of Form, Boolean) = Nothing) As String
         Dim output As New StringWriter()
         OnUi(Sub()
-                 Dim console As TextWriter = System.Console.Out
-                 System.Console.SetOut(output)
+                 Start.Output = output
                  Try
                      Start.Run(command)
                  Finally
-                     System.Console.SetOut(console)
+                     Start.Output = Console.Out
                  End Try
              End Sub, answer)
         Return output.ToString()
