@@ -187,7 +187,8 @@ Partial Public Class ExplorerColWrapper
                         xmlProfile.Load(CUAppDATA & "\Zalmenia\csaddin.xml")
                         Dim strstremail As String = xmlProfile.SelectSingleNode("//URL").InnerText
                         strUrl = strstremail
-                        If strstremail.Substring(0, 7) = "http://" Then strUrl = strstremail.Substring(7, strstremail.Length - 7)
+                        If strstremail.StartsWith("http://") Then strUrl = strstremail.Substring(7, strstremail.Length - 7)
+                        If strstremail.StartsWith("https://") Then strUrl = strstremail.Substring(8)
                         uname = Decrypt(xmlProfile.SelectSingleNode("//user").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
                         pkey = Decrypt(xmlProfile.SelectSingleNode("//Password").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
                         cmpcd = Decrypt(xmlProfile.SelectSingleNode("//CompanyID").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
@@ -226,8 +227,9 @@ Partial Public Class ExplorerColWrapper
                 MsgBox("Error while reading user credentials xml: " & ex.Message & ex.StackTrace)
             End Try
 
+            sec_soket = xmlDoc1.SelectSingleNode("//sec_soket").InnerText
             strUrlFromXml = "/" & xmlDoc1.SelectSingleNode("//url").InnerText
-            If strUrlFromXml Is Nothing OrElse strUrlFromXml = "" Then strUrlFromXml = "/zalmenia/outlook/email_in.php?"
+            If strUrlFromXml Is Nothing OrElse strUrlFromXml = "/" Then strUrlFromXml = "/zalmenia/outlook/email_in.php?"
 
             Return True
 
@@ -292,7 +294,7 @@ Partial Public Class ExplorerColWrapper
         Dim strAddr As String = ""
 
         'This whole try block is added for check the mailitem from which popup button clicked
-        If CurrentExplorer.Selection.Item(1).MessageClass = "REPORT.IPM.Note.NDR" Then
+        If CurrentExplorer.Selection.Count > 0 AndAlso CurrentExplorer.Selection.Item(1).MessageClass = "REPORT.IPM.Note.NDR" Then
             MessageBox.Show("Processing this email is not allowed. This is not standard email message.", "Zalmenia")
             Exit Sub
 
@@ -305,7 +307,7 @@ Partial Public Class ExplorerColWrapper
             End Try
         End If
 
-        Dim address = CurrentExplorer.Selection.Item(1)
+        Dim address = CurrentExplorer.Selection
         address = CurrentExplorer.Selection
 
         For i As Integer = 1 To address.Count
@@ -337,9 +339,9 @@ Partial Public Class ExplorerColWrapper
                     Return
                 Else
                     If sec_soket = "1" Then
-                        RstrLink = "https://" & strUrl & strUrlFromXml & "emode=IN&cmpcd=" & cmpcd & "&uname=" & uname & "&pkey=" & pkey & "&apmid=" & strid(0) & "&cntFlag=" & strLink & "&emailid=" & strAddr
+                        RstrLink = "https://" & strUrl & strUrlFromXml & "emode=IN&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & strid(0) & "&cntFlag=" & strLink & "&emailid=" & System.Net.WebUtility.UrlEncode(strAddr)
                     Else
-                        RstrLink = "http://" & strUrl & strUrlFromXml & "emode=IN&cmpcd=" & cmpcd & "&uname=" & uname & "&pkey=" & pkey & "&apmid=" & strid(0) & "&cntFlag=" & strLink & "&emailid=" & strAddr
+                        RstrLink = "http://" & strUrl & strUrlFromXml & "emode=IN&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & strid(0) & "&cntFlag=" & strLink & "&emailid=" & System.Net.WebUtility.UrlEncode(strAddr)
                     End If
 
                     msgId = RstrLink
@@ -482,9 +484,9 @@ after0:             Dim wb As New System.Net.WebClient
                 SendAttList(CurrentExplorer.Selection.Item(1), Eid)
                 If strLink = "1" Then
                     Try
-                        Dim saveMsg As IO.StreamWriter = IO.File.CreateText(tmpFldr & "\Zalmenia\message.html")
-                        saveMsg.WriteLine(CurrentExplorer.Selection.Item(1).HTMLBody)
-                        saveMsg.Close()
+                        Using saveMsg As IO.StreamWriter = IO.File.CreateText(tmpFldr & "\Zalmenia\message.html")
+                            saveMsg.WriteLine(CurrentExplorer.Selection.Item(1).HTMLBody)
+                        End Using
                     Catch ex As Exception
                         MsgBox("Error occured while saving mail content. ")
 
@@ -547,8 +549,8 @@ after0:             Dim wb As New System.Net.WebClient
                                     Dim mymail As String = CurrentExplorer.Session.CurrentUser.AddressEntry.Address
                                     Dim mysname As String = CurrentExplorer.Selection.Item(1).SenderName
 
-                                    If mysname <> "" Then OpenBrow += "&email_fname=" & mysname
-                                    If mymail <> "" Then IO.File.AppendAllText(tmpFldr & "\Zalmenia\mail_details.php", "$email_rcpts='" & mymail & "';")
+                                    If mysname <> "" Then OpenBrow += "&email_fname=" & System.Net.WebUtility.UrlEncode(mysname)
+                                    If mymail <> "" Then IO.File.AppendAllText(tmpFldr & "\Zalmenia\mail_details.php", "$email_rcpts='" & InspectorWrapper.EscapePhpLiteral(mymail) & "';")
 
                                     IO.File.AppendAllText(tmpFldr & "\Zalmenia\mail_details.php", vbCrLf & "?> ")
                                     Dim outp As String = ""
@@ -606,9 +608,9 @@ after0:             Dim wb As New System.Net.WebClient
                                     If a.Contains("JOBID") OrElse a.Contains("RECID") Then
                                         Dim sp() As String = a.Split(":")
                                         If sp(0).Trim = "JOBID" Then
-                                            OpenBrow += "&JBCID=" & sp(1).Trim
+                                            OpenBrow += "&JBCID=" & System.Net.WebUtility.UrlEncode(sp(1).Trim)
                                         ElseIf sp(0).Trim = "RECID" Then
-                                            OpenBrow += "&RECID=" & sp(1).Trim
+                                            OpenBrow += "&RECID=" & System.Net.WebUtility.UrlEncode(sp(1).Trim)
                                         End If
                                     End If
                                 Next
@@ -681,20 +683,20 @@ after0:             Dim wb As New System.Net.WebClient
 
             If toRcpts <> "" Then
                 If toRcpts(toRcpts.Length - 1) = ";" Then toRcpts = toRcpts.Substring(0, toRcpts.Length - 1)
-                myrtn = "$email_to='" & toRcpts & "'; " & vbCrLf
+                myrtn = "$email_to='" & InspectorWrapper.EscapePhpLiteral(toRcpts) & "'; " & vbCrLf
             End If
 
 
             If ccs <> "" Then
                 If ccs(ccs.Length - 1) = ";" Then ccs = ccs.Substring(0, ccs.Length - 1)
-                myrtn = myrtn & "$email_cc='" & ccs & "'; " & vbCrLf
+                myrtn = myrtn & "$email_cc='" & InspectorWrapper.EscapePhpLiteral(ccs) & "'; " & vbCrLf
             End If
             Dim tme As Date = olMail.ReceivedTime
             dt = tme.ToString("D")
             tme = olMail.ReceivedTime
             tm = tme.ToString("t")
             tm = dt & " " & tm & ";"
-            myrtn = myrtn & "$email_time='" & tm & "'; " & vbCrLf
+            myrtn = myrtn & "$email_time='" & InspectorWrapper.EscapePhpLiteral(tm) & "'; " & vbCrLf
 
         Catch ex As Exception
             MessageBox.Show("Couldn't get Recipients: " & ex.Message & vbCrLf & ex.StackTrace, "Zalmenia")
@@ -709,9 +711,9 @@ after0:             Dim wb As New System.Net.WebClient
         Dim strRtn As String = ""
         For Each oAttach As Outlook.Attachment In olMail.Attachments
             If strRtn = "" Then
-                strRtn = "<?php" & vbCrLf & "$atmnts='" & oAttach.FileName.Replace(" ", "_").Replace("'", "$$$")
+                strRtn = "<?php" & vbCrLf & "$atmnts='" & InspectorWrapper.EscapePhpLiteral(oAttach.FileName.Replace(" ", "_").Replace("'", "$$$"))
             Else
-                strRtn = strRtn & "^" & oAttach.FileName.Replace(" ", "_").Replace("'", "$$$")
+                strRtn = strRtn & "^" & InspectorWrapper.EscapePhpLiteral(oAttach.FileName.Replace(" ", "_").Replace("'", "$$$"))
 
             End If
         Next
@@ -793,10 +795,10 @@ after0:             Dim wb As New System.Net.WebClient
 
             If strUrl IsNot Nothing Or strUrl <> "" Then
                 If sec_soket = "1" Then
-                    RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & cmpcd & "&uname=" & uname & "&pkey=" & pkey & "&apmid=" & Ctlid & "&email=" & strda & "&sname=" & fromName & "&subj=" & Sjt
+                    RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & System.Net.WebUtility.UrlEncode(strda) & "&sname=" & System.Net.WebUtility.UrlEncode(fromName) & "&subj=" & System.Net.WebUtility.UrlEncode(Sjt)
 
                 Else
-                    RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & cmpcd & "&uname=" & uname & "&pkey=" & pkey & "&apmid=" & Ctlid & "&email=" & strda & "&sname=" & fromName & "&subj=" & Sjt
+                    RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & System.Net.WebUtility.UrlEncode(strda) & "&sname=" & System.Net.WebUtility.UrlEncode(fromName) & "&subj=" & System.Net.WebUtility.UrlEncode(Sjt)
                 End If
 
             End If
@@ -804,7 +806,7 @@ after0:             Dim wb As New System.Net.WebClient
         Catch ex As Exception
 
             MsgBox("Exception occurred while creating link for Zalmenia. ", MsgBoxStyle.Exclamation)
-            Addtrace("CREATED LINK : " & If(String.IsNullOrEmpty(pkey), RstrLink, RstrLink.Replace(pkey, "***")))
+            Addtrace("CREATED LINK : " & If(String.IsNullOrEmpty(pkey), RstrLink, RstrLink.Replace(pkey, "***").Replace(System.Net.WebUtility.UrlEncode(pkey), "***")))
             Addtrace("Exception occurred in CreateLinkWithAtts - " & ex.Message)
 
         End Try
@@ -820,7 +822,7 @@ after0:             Dim wb As New System.Net.WebClient
         End If
     End Sub
     Private Sub DisableAllActionButtons()
-
+        If myActionsButtons Is Nothing Then Exit Sub
         For idx As Integer = 0 To myActionsButtons.GetUpperBound(0)
             If ZalmeniaButtonNavigator.Item(idx).Attributes.GetNamedItem("content").Value <> "2" Then
                 CType(myActionsButtons(idx), Microsoft.Office.Core._CommandBarButton).Enabled = False
@@ -831,7 +833,7 @@ after0:             Dim wb As New System.Net.WebClient
     End Sub
 
     Private Sub DisableAllActionButtonsForFolder()
-
+        If myActionsButtons Is Nothing Then Exit Sub
         For idx As Integer = 0 To myActionsButtons.GetUpperBound(0)
             CType(myActionsButtons(idx), Microsoft.Office.Core._CommandBarButton).Enabled = False
         Next

@@ -20,7 +20,7 @@ Public Class ExplorerWrapperCollection : Inherits System.Collections.DictionaryB
 
   Public ReadOnly Property keys() As System.Collections.ICollection
     Get
-      Return Dictionary.Values
+      Return Dictionary.Keys
     End Get
   End Property
 

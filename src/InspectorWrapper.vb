@@ -118,7 +118,7 @@ Partial Public Class InspectorWrapper
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show("Error while getting values for profile bar." & vbNewLine & ex.Message, "Zalmenia")
         Finally
             DomDoc2 = Nothing
             DomDoc1 = Nothing
@@ -147,6 +147,8 @@ Partial Public Class InspectorWrapper
             responseStream = response.GetResponseStream()
             reader = New StreamReader(responseStream, Encoding.Default)
             line = reader.ReadToEnd
+            reader.Close()
+            response.Close()
 
             If line Is Nothing Or line = "" Then
                 Return 0
@@ -191,7 +193,7 @@ Partial Public Class InspectorWrapper
             If strUrlFromXml Is Nothing Then 'previously retrieved url value from config xml file
                 strUrlFromXml = "/zalmenia/outlook/email_in.php?"
             End If
-            RstrLink = strUrl + strUrlFromXml & "emode=" & emode & "&cmpcd=" + cmpcd & "&uname=" + uname & "&pkey=" + pkey & "&apmid=" & apmid & "&email=" & email & "&sname=" & sname & "&subj=" & subj & "&atmnts=" & atmnts
+            RstrLink = strUrl + strUrlFromXml & "emode=" & emode & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & apmid & "&email=" & WebUtility.UrlEncode(email) & "&sname=" & WebUtility.UrlEncode(sname) & "&subj=" & WebUtility.UrlEncode(subj) & "&atmnts=" & WebUtility.UrlEncode(atmnts)
 
         Catch ex As Exception
             MessageBox.Show("Error occurred while building link.", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -240,7 +242,7 @@ Partial Public Class InspectorWrapper
             Next
 
             If Not strUrl Is Nothing And strUrl <> "" Then
-                strLink = strUrl + strUrlFromXml & "emode=" & emode & "&cmpcd=" + cmpcd & "&uname=" + uname & "&pkey=" + pkey & "&apmid=" & apmid & "&email=" & email & "&sname=" & sname
+                strLink = strUrl + strUrlFromXml & "emode=" & emode & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & apmid & "&email=" & WebUtility.UrlEncode(email) & "&sname=" & WebUtility.UrlEncode(sname)
             End If
             Addtrace("strLink :- " & HideKey(strLink))
             apmid1 = ""
@@ -304,6 +306,8 @@ Partial Public Class InspectorWrapper
 
                         If strurrlXml.StartsWith("http://") Then
                             strUrl = strurrlXml.Substring(7, strurrlXml.Length - 7)
+                        ElseIf strurrlXml.StartsWith("https://") Then
+                            strUrl = strurrlXml.Substring(8)
                         End If
 
                         uname = Decrypt(XmlDoc.SelectSingleNode("//user").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
@@ -348,7 +352,7 @@ Partial Public Class InspectorWrapper
             sec_soket = cDoc.SelectSingleNode("//sec_soket").InnerText
 
             strUrlFromXml = "/" & cDoc.SelectSingleNode("//url").InnerText
-            If strUrlFromXml Is Nothing OrElse strUrlFromXml = "" Then
+            If strUrlFromXml Is Nothing OrElse strUrlFromXml = "/" Then
                 strUrlFromXml = "/zalmenia/outlook/email_in.php?"
             End If
             strComposeZalmeniaName = cDoc.SelectSingleNode("//ComposeButton").InnerText
@@ -430,7 +434,7 @@ Partial Public Class InspectorWrapper
         Dim errChckDir As Boolean = False
         Dim errUploadAttach As Boolean = False
 
-        Dim aUrl As String
+        Dim aUrl As String = ""
         Dim mFrm As cb = Nothing
         Dim tempMsgId As String = ""
 
@@ -482,9 +486,9 @@ Partial Public Class InspectorWrapper
                 RstrLink = ""
                 If strUrl IsNot Nothing AndAlso strUrl <> "" Then
                     If sec_soket = "1" Then
-                        RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + cmpcd & "&uname=" + uname & "&pkey=" + pkey & "&apmid=" & SpaceInTag(0) & "&cntFlag=" & cntFlag & "&emailid=" & str1
+                        RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & SpaceInTag(0) & "&cntFlag=" & cntFlag & "&emailid=" & WebUtility.UrlEncode(str1)
                     Else
-                        RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + cmpcd & "&uname=" + uname & "&pkey=" + pkey & "&apmid=" & SpaceInTag(0) & "&cntFlag=" & cntFlag & "&emailid=" & str1
+                        RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & SpaceInTag(0) & "&cntFlag=" & cntFlag & "&emailid=" & WebUtility.UrlEncode(str1)
                     End If
                     If RstrLink <> "" And Not RstrLink Is Nothing Then
                         msgId = RstrLink
@@ -542,16 +546,16 @@ Partial Public Class InspectorWrapper
                         chkattach = False
                         'Upload attachment
                         Try
-                            If File.Exists(tmpFldr & "\Zalmenia\" & Attmnts.FileName.Replace(" ", "_")) Then
-                                If IsFileOpen(tmpFldr & "\Zalmenia\" & Attmnts.FileName.Replace(" ", "_")) Then
+                            If File.Exists(tmpFldr & "\Zalmenia\" & Path.GetFileName(Attmnts.FileName.Replace(" ", "_"))) Then
+                                If IsFileOpen(tmpFldr & "\Zalmenia\" & Path.GetFileName(Attmnts.FileName.Replace(" ", "_"))) Then
                                     MessageBox.Show("Please close file - """ & Attmnts.FileName.Replace(" ", "_") & """ before proceed.", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                     Continue For
                                 Else
-                                    File.Delete(tmpFldr & "\Zalmenia\" & Attmnts.FileName.Replace(" ", "_"))
+                                    File.Delete(tmpFldr & "\Zalmenia\" & Path.GetFileName(Attmnts.FileName.Replace(" ", "_")))
                                 End If
                             End If
 
-                            attachmentPath = tmpFldr & "\Zalmenia\" & Attmnts.FileName.Replace(" ", "_")
+                            attachmentPath = tmpFldr & "\Zalmenia\" & Path.GetFileName(Attmnts.FileName.Replace(" ", "_"))
                             Attmnts.SaveAsFile(attachmentPath)
                         Catch ex As Exception
                             chkattach = True
@@ -594,8 +598,8 @@ Partial Public Class InspectorWrapper
                                 errUploadAttach = True
                             Finally
                                 Try
-                                    If File.Exists(tmpFldr & "\Zalmenia\" & Attmnts.FileName.Replace(" ", "_")) Then
-                                        My.Computer.FileSystem.DeleteFile((tmpFldr & "\Zalmenia\" & Attmnts.FileName.Replace(" ", "_")))
+                                    If File.Exists(tmpFldr & "\Zalmenia\" & Path.GetFileName(Attmnts.FileName.Replace(" ", "_"))) Then
+                                        My.Computer.FileSystem.DeleteFile((tmpFldr & "\Zalmenia\" & Path.GetFileName(Attmnts.FileName.Replace(" ", "_"))))
                                     End If
 
                                     wbClient.Dispose()
@@ -610,9 +614,9 @@ Partial Public Class InspectorWrapper
                     'Upload mail content as message.html file.
                     If flgUC Then
                         Try
-                            Dim strm As StreamWriter = File.CreateText(tmpFldr & "\Zalmenia\message.html")
-                            strm.WriteLine(Globals.ThisAddIn.Application.ActiveInspector().CurrentItem.HTMLBody)
-                            strm.Close()
+                            Using strm As StreamWriter = File.CreateText(tmpFldr & "\Zalmenia\message.html")
+                                strm.WriteLine(Globals.ThisAddIn.Application.ActiveInspector().CurrentItem.HTMLBody)
+                            End Using
                         Catch ex As Exception
                             MsgBox("Error occured while saving mail content. ")
                         End Try
@@ -694,7 +698,7 @@ Partial Public Class InspectorWrapper
                                     Dim us As String = CurrentInsp.Session.CurrentUser.AddressEntry.Address
                                     Dim emailFrom As String = Globals.ThisAddIn.Application.ActiveInspector.CurrentItem.SenderName
                                     If Not emailFrom = "" Then
-                                        aUrl = aUrl & "&email_fname=" & emailFrom
+                                        aUrl = aUrl & "&email_fname=" & WebUtility.UrlEncode(emailFrom)
                                     End If
                                     If Not us = "" Then
                                         File.AppendAllText(tmpFldr & "\Zalmenia\mail_details.php", "$email_rcpts='" & EscapePhpLiteral(us) & "';")
@@ -766,9 +770,9 @@ Partial Public Class InspectorWrapper
                                     If header.Contains("JOBID") OrElse header.Contains("RECID") Then
                                         Dim hdrParts() As String = header.Split(":")
                                         If hdrParts(0).Trim() = "JOBID" Then
-                                            aUrl = aUrl & "&JBCID=" & hdrParts(1).Trim()
+                                            aUrl = aUrl & "&JBCID=" & WebUtility.UrlEncode(hdrParts(1).Trim())
                                         ElseIf hdrParts(0).Trim() = "RECID" Then
-                                            aUrl = aUrl & "&RECID=" & hdrParts(1).Trim()
+                                            aUrl = aUrl & "&RECID=" & WebUtility.UrlEncode(hdrParts(1).Trim())
                                         End If
                                     End If
                                 Next
@@ -787,7 +791,7 @@ Partial Public Class InspectorWrapper
                     End If
                 Catch ex As Exception
                     MsgBox("Error occured while opening Browser. Please try again. " & vbNewLine & ex.Message, 64, "Zalmenia")
-                    Addtrace("aUrl : " & HideKey(msgId))
+                    Addtrace("aUrl : " & HideKey(aUrl))
                 End Try
             End If
         Catch ex As Exception
@@ -996,11 +1000,11 @@ Partial Public Class InspectorWrapper
 
                 If sec_soket = "1" Then
 
-                    RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" & emode & "&cmpcd=" + cmpcd & "&uname=" + uname & "&pkey=" + pkey & "&apmid=" & Ctlid & "&email=" & email & "&sname=" & sname & "&subj=" & subj
+                    RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" & emode & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & WebUtility.UrlEncode(email) & "&sname=" & WebUtility.UrlEncode(sname) & "&subj=" & WebUtility.UrlEncode(subj)
 
                 Else
 
-                    RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" & emode & "&cmpcd=" + cmpcd & "&uname=" + uname & "&pkey=" + pkey & "&apmid=" & Ctlid & "&email=" & email & "&sname=" & sname & "&subj=" & subj
+                    RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" & emode & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & WebUtility.UrlEncode(email) & "&sname=" & WebUtility.UrlEncode(sname) & "&subj=" & WebUtility.UrlEncode(subj)
                 End If
             End If
         Catch ex As Exception
@@ -1012,7 +1016,7 @@ Partial Public Class InspectorWrapper
     End Sub
 
     'Escapes text for use inside a single-quoted PHP string literal.
-    Private Shared Function EscapePhpLiteral(ByVal text As String) As String
+    Friend Shared Function EscapePhpLiteral(ByVal text As String) As String
         If String.IsNullOrEmpty(text) Then
             Return text
         End If
@@ -1024,6 +1028,6 @@ Partial Public Class InspectorWrapper
         If String.IsNullOrEmpty(text) OrElse String.IsNullOrEmpty(pkey) Then
             Return text
         End If
-        Return text.Replace(pkey, "****")
+        Return text.Replace(pkey, "****").Replace(WebUtility.UrlEncode(pkey), "****")
     End Function
 End Class

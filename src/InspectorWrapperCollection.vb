@@ -15,7 +15,7 @@ Public Class InspectorWrapperCollection
     End Property
     Public ReadOnly Property keys() As System.Collections.ICollection
         Get
-            Return MyBase.Dictionary.Values
+            Return MyBase.Dictionary.Keys
         End Get
     End Property
     Public Sub Remove(ByVal theKey As String)

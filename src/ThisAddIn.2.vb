@@ -181,6 +181,7 @@ Partial Public NotInheritable Class ThisAddIn
             Dim img As ImageList = New ImageList
             img.Images.Add(res)
             convertIcon = ConvertImage.Convert(img.Images.Item(0))
+            img.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
@@ -197,6 +198,7 @@ Partial Public NotInheritable Class ThisAddIn
             Dim img As ImageList = New ImageList
             img.Images.Add(res)
             convertIcon = ConvertImage.Convert(img.Images.Item(0))
+            img.Dispose()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try

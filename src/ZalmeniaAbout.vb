@@ -61,36 +61,43 @@ Public NotInheritable Class ZalmeniaAbout
   End Sub
 
   Private Sub Version_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Version.Click
-    Dim latest As Double
-    Dim current As Double
+    Dim latest As System.Version
+    Dim current As System.Version
     Dim WebClient As New System.Net.WebClient
     Dim r As String
     Dim s As String
     Dim u As String
-    r = My.Application.Info.Version.ToString
-    u = "http://updates.example/support/downloads/Version.txt"
-    If System.IO.File.Exists(tmpFldr & "\Zalmenia\version.txt") Then
-      System.IO.File.Delete(tmpFldr & "\Zalmenia\version.txt")
-    End If
-    WebClient.DownloadFile(u, tmpFldr & "\Zalmenia\version.txt")
-    s = System.IO.File.ReadAllText(tmpFldr & "\Zalmenia\version.txt")
-    latest = Convert.ToDouble(s.Substring(0, 3))
-    current = Convert.ToDouble(r.Substring(0, 3))
-
-    If latest > current Then
-      Dim ConfirmDialog As DialogResult
-      ConfirmDialog = MessageBox.Show("There is an update available for the add-in." & vbCrLf & "Do you want to install it?", "Zalmenia", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-
-      If ConfirmDialog = DialogResult.Yes Then
-        Dim url As String = "http://updates.example/support/downloads/ZalmeniaTest4.msi"
-        WebClient.DownloadFile(url, tmpFldr & "\Zalmenia\ZalmeniaSetup.msi")
-        System.Diagnostics.Process.Start(tmpFldr & "\Zalmenia\ZalmeniaSetup.msi")
+    Try
+      r = My.Application.Info.Version.ToString
+      u = "http://updates.example/support/downloads/Version.txt"
+      If System.IO.File.Exists(tmpFldr & "\Zalmenia\version.txt") Then
+        System.IO.File.Delete(tmpFldr & "\Zalmenia\version.txt")
       End If
-    Else
-      MessageBox.Show("Your add-in is upto date", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Information)
-    End If
-    If System.IO.File.Exists(tmpFldr & "\Zalmenia\version.txt") Then
-      System.IO.File.Delete(tmpFldr & "\Zalmenia\version.txt")
-    End If
+      WebClient.DownloadFile(u, tmpFldr & "\Zalmenia\version.txt")
+      s = System.IO.File.ReadAllText(tmpFldr & "\Zalmenia\version.txt")
+      latest = New System.Version(s.Trim)
+      current = New System.Version(r)
+
+      If latest > current Then
+        Dim ConfirmDialog As DialogResult
+        ConfirmDialog = MessageBox.Show("There is an update available for the add-in." & vbCrLf & "Do you want to install it?", "Zalmenia", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+
+        If ConfirmDialog = DialogResult.Yes Then
+          Dim url As String = "http://updates.example/support/downloads/ZalmeniaTest4.msi"
+          WebClient.DownloadFile(url, tmpFldr & "\Zalmenia\ZalmeniaSetup.msi")
+          System.Diagnostics.Process.Start(tmpFldr & "\Zalmenia\ZalmeniaSetup.msi")
+        End If
+      Else
+        MessageBox.Show("Your add-in is upto date", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Information)
+      End If
+      If System.IO.File.Exists(tmpFldr & "\Zalmenia\version.txt") Then
+        System.IO.File.Delete(tmpFldr & "\Zalmenia\version.txt")
+      End If
+    Catch ex As Exception
+      MessageBox.Show("Couldn't update the add-in." & vbCrLf & ex.Message, "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      Addtrace("Error while checking for updates - " & ex.Message)
+    Finally
+      WebClient.Dispose()
+    End Try
   End Sub
 End Class

@@ -23,6 +23,9 @@ Public Class ZalmeniaBrowser
             Me.Text = WebBrowser1.DocumentTitle
         End If
     End Sub
+    Private Sub ZalmeniaBrowser_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+        abc.Abort()
+    End Sub
     Private Sub WebBrowser1_NewWindow(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles WebBrowser1.NewWindow
 
     End Sub

@@ -194,7 +194,7 @@ Public Class frmOptions
                                         MessageBox.Show("Please provide valid login credentials in Options")
                                         Exit Sub
                                     Else
-                                        strPath = "http://" & strUrl & strUrlFromXml & "emode=XML&cmpcd=" & cmpcd & "&uname=" & uname & "&pkey=" & pkey & "&olk_profile=1"
+                                        strPath = If(sec_soket = "1", "https://", "http://") & strUrl & strUrlFromXml & "emode=XML&cmpcd=" & WebUtility.UrlEncode(cmpcd) & "&uname=" & WebUtility.UrlEncode(uname) & "&pkey=" & WebUtility.UrlEncode(pkey) & "&olk_profile=1"
                                         DownloadXmlFile = 1
                                         Dim DwnPop As New cb
                                         DwnPop.NavToXmlPage(strPath)
@@ -204,7 +204,7 @@ Public Class frmOptions
                                     End If
                                 Catch ex As Exception
                                     MessageBox.Show("Error occured while downloading XML file . ")
-                                    Addtrace("ConfDwnld URL : " & strPath.Replace("&pkey=" & pkey, "&pkey=***"))
+                                    Addtrace("ConfDwnld URL : " & strPath.Replace("&pkey=" & WebUtility.UrlEncode(pkey), "&pkey=***"))
                                     Addtrace("Error occured while downloading XML file - " & ex.Message)
                                     Exit Sub
                                 End Try
@@ -321,7 +321,7 @@ Public Class frmOptions
             ComboBox1.Items.Clear()
             Call PopulateProfiles()
             populate = 0
-            If ComboBox1.Items.Count > 1 Then
+            If ComboBox1.Items.Count > 0 Then
                 ComboBox1.SelectedIndex = 0
             End If
         End If
@@ -336,17 +336,21 @@ Public Class frmOptions
         If strUrl.Length > 7 Then
             If (strUrl.Substring(0, 7) = "http://") Then
                 strUrl = strUrl.Substring(7, strUrl.Length - 7)
+            ElseIf strUrl.StartsWith("https://") Then
+                strUrl = strUrl.Substring(8)
             End If
         End If
 
         Try
-            strPath = "http://" & strUrl & "/zalmenia/outlook/file_upload.php?accountCheck=1&userAccount=1&user=" & txtUserName.Text & "&okey=" & txtPassword.Text & "&cmpcd=" & txtCompanyID.Text
+            strPath = If(sec_soket = "1", "https://", "http://") & strUrl & "/zalmenia/outlook/file_upload.php?accountCheck=1&userAccount=1&user=" & WebUtility.UrlEncode(txtUserName.Text) & "&okey=" & WebUtility.UrlEncode(txtPassword.Text) & "&cmpcd=" & WebUtility.UrlEncode(txtCompanyID.Text)
             WConn.Headers.Add("Content-Type", "text/html")
             str = WConn.DownloadString(strPath)
         Catch ex As Exception
             Addtrace("Output from CheckUser: " & str)
             Addtrace("Error in ChkUsr: " & ex.Message & ex.StackTrace)
             Return False
+        Finally
+            WConn.Dispose()
         End Try
         If str = "1" Then
             Return True

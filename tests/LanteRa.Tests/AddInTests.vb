@@ -116,6 +116,27 @@ Public Class AddInTests
         Assert.Equal("demo123", Decrypt(Csaddin().SelectSingleNode("//Password").InnerText, Key))
     End Sub
 
+    <Fact>
+    Public Sub OptionsTakesAnHttpsAddressAndAPasswordOfAnyCharacters()
+        File.AppendAllText(ServerFile("accounts.txt"), "kim;p&ss+1 %;ZA01;demo_config.xml" & vbLf)
+        Dim before As Integer = fx.Messages.Count
+        Dim pressed As Boolean
+        Try
+            fx.Run("click Options", Function(f)
+                                        If Not TypeOf f Is frmOptions Then Return False
+                                        If Not pressed Then
+                                            pressed = Host.Press(f, "DownloadProfilesBtn", "txtZalmeniaURL", "https://" & url, "txtUserName", "kim", "txtPassword", "p&ss+1 %")
+                                            Return False
+                                        End If
+                                        Return DownloadXmlFile = 0 AndAlso Host.Press(f, "Cancel_Button")
+                                    End Function)
+        Finally
+            uname = "demo"
+            pkey = "demo123"
+        End Try
+        Assert.Equal({"Outlook Profiles downloaded successfully."}, fx.Messages.Skip(before))
+    End Sub
+
     Private Sub DownloadProfiles()
         Dim pressed As Boolean
         fx.Run("click Options", Function(f)
@@ -182,11 +203,11 @@ Public Class AddInTests
         Assert.Contains("$atmnts='notes.txt^price_list.csv';", File.ReadAllText(Path.Combine(folder, "atmt_details.php")))
         Dim details As String = File.ReadAllText(Path.Combine(folder, "mail_details.php"))
         Assert.Contains("$email_to='bob.stone@zalmenia.example;ann.lee@zalmenia.example';", details)
-        Assert.Contains("$email_cc='carol.diaz@client.example';", details)
+        Assert.Contains("$email_cc='carol.diaz@client.example;dan.o\'neil@client.example';", details)
         Assert.Contains("$email_rcpts='bob.stone@zalmenia.example';", details)
         Assert.Contains("price list", File.ReadAllText(Path.Combine(folder, "message.html")))
         Assert.Equal(Path.GetFileName(folder), request("mailId"))
-        Assert.Equal("1001|1|demo|jane.roe@client.example|Jane Roe|4711|0815|40|700|700", String.Join("|", {"apmid", "cntFlag", "uname", "email", "email_fname", "JBCID", "RECID", "frameWidth", "PHeight", "PWidth"}.Select(Function(n) request(n))))
+        Assert.Equal("1001|1|demo|jane.roe+quotes@client.example|Jane Roe|4711|0815|40|700|700", String.Join("|", {"apmid", "cntFlag", "uname", "email", "email_fname", "JBCID", "RECID", "frameWidth", "PHeight", "PWidth"}.Select(Function(n) request(n))))
         Assert.Equal("Quote *@*Q4@*@ $*^ 15@**$ $qt$rebate$qt$ for job @*$7", request("subj"))
     End Sub
 
@@ -222,7 +243,7 @@ Public Class AddInTests
         Dim folder As String = MailFolder("Projects", 1)
         Assert.Equal({"atmt_details.php", "mail_details.php", "message.html"}, Names(folder))
         Assert.Contains("$email_rcpts='bob.stone@zalmenia.example';", File.ReadAllText(Path.Combine(folder, "mail_details.php")))
-        Assert.Equal(Path.GetFileName(folder) & "|1001|1|ann.lee@zalmenia.example|North site plan", String.Join("|", {"mailId", "apmid", "cntFlag", "email", "subj"}.Select(Function(n) request(n))))
+        Assert.Equal(Path.GetFileName(folder) & "|1001|1|ann.lee@zalmenia.example|Ann Lee & Co|Ann Lee & Co|North site plan", String.Join("|", {"mailId", "apmid", "cntFlag", "email", "sname", "email_fname", "subj"}.Select(Function(n) request(n))))
     End Sub
 
     <Fact>
@@ -231,6 +252,9 @@ Public Class AddInTests
         Dim request As Specialized.NameValueCollection = Popup("click Open Record")
         Assert.Equal("11|2|tom.baker@supplier.example", String.Join("|", {"apmid", "cntFlag", "emailid"}.Select(Function(n) request(n))))
         Assert.False(Directory.Exists(MailFolder("Inbox", 2)))
+        ' With nothing selected it stays enabled, and opens the page without an address.
+        fx.OnUi(Sub() Start.OutlookApp.ActiveExplorer().ClearSelection())
+        Assert.Equal("11|2|", String.Join("|", {"apmid", "cntFlag", "emailid"}.Select(Function(n) Popup("click Open Record")(n))))
     End Sub
 
     <Fact>
@@ -255,12 +279,15 @@ Public Class AddInTests
             ' No profile chosen: the profiles themselves, and the page path is read all the same.
             Dim doc As XmlDocument = Csaddin()
             doc.SelectSingleNode("//Profile").InnerText = ""
+            doc.SelectSingleNode("//URL").InnerText = "https://" & url
             doc.Save(AppFile("csaddin.xml"))
             For Each read As Func(Of Boolean) In New Func(Of Boolean)() {AddressOf ExplorerColWrapper.ReadXml, AddressOf InspectorWrapper.ReadXml}
                 strUrlFromXml = Nothing
                 uname = Nothing
+                strUrl = Nothing
+                sec_soket = Nothing
                 Assert.True(read())
-                Assert.Equal("/zalmenia/outlook/email_in.php?|demo", strUrlFromXml & "|" & uname)
+                Assert.Equal("/zalmenia/outlook/email_in.php?|demo|" & url & "|0", strUrlFromXml & "|" & uname & "|" & strUrl & "|" & sec_soket)
             Next
             Assert.Equal({"profile", "profile"}, ExplorerColWrapper.GetNodeList.Cast(Of XmlNode).Select(Function(n) n.Name))
             ' A chosen profile: its buttons.
@@ -298,18 +325,18 @@ Public Class AddInTests
         Dim helper As ExplorerHelperClass = Start.AddIn.myApplicationWrapper.allExplorerHelper
         fx.OnUi(Sub()
                     Start.Run("window")
-                    Dim explorer As ExplorerColWrapper = RegisteredExplorers().keys.Cast(Of ExplorerColWrapper).OrderBy(Function(w) w.Key).Last()
+                    Dim explorer As ExplorerColWrapper = RegisteredExplorers()(RegisteredExplorers().keys.Cast(Of String).Max(Function(k) CInt(k)))
                     helper.KillExpl(explorer.Key, New ExplorerColWrapper)
-                    Assert.Contains(explorer, RegisteredExplorers().keys.Cast(Of ExplorerColWrapper))
+                    Assert.Same(explorer, RegisteredExplorers()(explorer.Key))
                     helper.KillExpl(explorer.Key, explorer)
-                    Assert.DoesNotContain(explorer, RegisteredExplorers().keys.Cast(Of ExplorerColWrapper))
+                    Assert.DoesNotContain(CStr(explorer.Key), RegisteredExplorers().keys.Cast(Of String))
                     Start.Run("close")
                     Start.Run("open 1")
-                    Dim inspector As InspectorWrapper = InspectorHelperClass.InspectorsList.keys.Cast(Of InspectorWrapper).OrderBy(Function(w) w.Key).Last()
+                    Dim inspector As InspectorWrapper = InspectorHelperClass.InspectorsList(InspectorHelperClass.InspectorsList.keys.Cast(Of String).Max(Function(k) CInt(k)))
                     helper.allInspHelper.KillInsp(inspector.Key, New InspectorWrapper)
-                    Assert.Contains(inspector, InspectorHelperClass.InspectorsList.keys.Cast(Of InspectorWrapper))
+                    Assert.Same(inspector, InspectorHelperClass.InspectorsList(inspector.Key))
                     helper.allInspHelper.KillInsp(inspector.Key, inspector)
-                    Assert.DoesNotContain(inspector, InspectorHelperClass.InspectorsList.keys.Cast(Of InspectorWrapper))
+                    Assert.DoesNotContain(CStr(inspector.Key), InspectorHelperClass.InspectorsList.keys.Cast(Of String))
                     Start.Run("close")
                 End Sub)
     End Sub
@@ -319,11 +346,7 @@ Public Class AddInTests
         fx.Run("click About", Function(f)
                                   If Not TypeOf f Is ZalmeniaAbout Then Return False
                                   shown = {f.Text, f.Controls.Find("Label5", True)(0).Text}
-                                  Try
-                                      If button IsNot Nothing Then Host.Press(f, button)
-                                  Catch ex As ComponentModel.Win32Exception
-                                      ' No Windows Installer here to start the downloaded setup.
-                                  End Try
+                                  If button IsNot Nothing Then Host.Press(f, button)
                                   Return Host.Press(f, "OKButton")
                               End Function)
         Return shown
@@ -350,9 +373,25 @@ Public Class AddInTests
         File.WriteAllText(ServerFile("downloads/Version.txt"), GetType(ThisAddIn).Assembly.GetName().Version.ToString())
         About("Version")
         Assert.Equal("Your add-in is upto date", fx.Messages.Last())
+        ' A locale that writes decimals with a comma.
+        ' (The UI thread runs the test's calls with the test's culture.)
+        Dim culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("fr-FR")
+        Try
+            About("Version")
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
+        Assert.Equal("Your add-in is upto date", fx.Messages.Last())
         File.WriteAllText(ServerFile("downloads/Version.txt"), "9.9.0.0")
         About("Version")
         Assert.Equal(File.ReadAllText(ServerFile("downloads/ZalmeniaTest4.msi")), File.ReadAllText(Path.Combine(Host.Temp, "ZalmeniaSetup.msi")))
+        ' No Windows Installer here to start it; nor a version file when the server fails.
+        Assert.StartsWith("Couldn't update the add-in.", fx.Messages.Last())
+        File.Delete(ServerFile("downloads/Version.txt"))
+        Dim shown As Integer = fx.Messages.Count
+        About("Version")
+        Assert.StartsWith("Couldn't update the add-in.", fx.Messages(shown))
     End Sub
 
     <Fact>

@@ -110,6 +110,10 @@ Public Class Host
                                                                            Messages.Add(Field(top, "msgbox_text"))
                                                                            CType(Field(top, "buttons"), Button())(0).PerformClick()
                                                                        End If
+                                                                   Catch ex As Exception
+                                                                       ' What a handler throws fails the test, and its dialog is closed.
+                                                                       failure = ex
+                                                                       top.Close()
                                                                    Finally
                                                                        busy.Remove(top)
                                                                    End Try
