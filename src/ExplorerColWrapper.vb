@@ -806,7 +806,7 @@ after0:             Dim wb As New System.Net.WebClient
         Catch ex As Exception
 
             MsgBox("Exception occurred while creating link for Zalmenia. ", MsgBoxStyle.Exclamation)
-            Addtrace("CREATED LINK : " & If(String.IsNullOrEmpty(pkey), RstrLink, RstrLink.Replace(pkey, "***").Replace(System.Net.WebUtility.UrlEncode(pkey), "***")))
+            Addtrace("CREATED LINK : " & InspectorWrapper.HideKey(RstrLink))
             Addtrace("Exception occurred in CreateLinkWithAtts - " & ex.Message)
 
         End Try

@@ -1024,7 +1024,7 @@ Partial Public Class InspectorWrapper
     End Function
 
     'Hides the password in text written to the trace log.
-    Private Shared Function HideKey(ByVal text As String) As String
+    Friend Shared Function HideKey(ByVal text As String) As String
         If String.IsNullOrEmpty(text) OrElse String.IsNullOrEmpty(pkey) Then
             Return text
         End If
