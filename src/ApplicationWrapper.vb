@@ -47,8 +47,7 @@ Public Class ApplicationWrapper
        ' adds one, so a second window makes it 2.
        mdlZalmenia.flagFirst = mdlZalmenia.flagFirst + 1
        'Add the Explorer that has just opened to the collection of Explorers
-       Dim st11 As String
-       st11 = allExplorerHelper.AddExp(Explorer)
+       allExplorerHelper.AddExp(Explorer)
 
    End Sub
 
@@ -60,8 +59,7 @@ Public Class ApplicationWrapper
    Private Sub AddExplorerInCollectionFirstTime(ByVal explorer As _
       Outlook.Explorer)
         On Error Resume Next
-        Dim st12 As String
-        st12 = allExplorerHelper.AddExp(explorer)
+        allExplorerHelper.AddExp(explorer)
 
 
    End Sub

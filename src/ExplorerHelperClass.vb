@@ -48,13 +48,12 @@ Public Class ExplorerHelperClass
 
     Private Sub myInspectors_NewInspector(ByVal Inspector As Outlook.Inspector) Handles myInspectors.NewInspector
         On Error Resume Next
-        Dim strID As String
         Dim Item As Object
 
         Item = Inspector.CurrentItem
         ' Only mail items are registered; other item types are ignored.
         If TypeOf Item Is Outlook.MailItem Then
-            strID = allInspHelper.AddInsp(Inspector)
+            allInspHelper.AddInsp(Inspector)
         End If
         Item = Nothing
     End Sub

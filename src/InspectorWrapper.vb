@@ -212,9 +212,7 @@ Partial Public Class InspectorWrapper
         Dim emode As String
         Dim email As String
         Dim sname As String
-        Dim HtmlBody As String
         Dim Attmnts As Outlook.Attachment
-        Dim MsgItem As Microsoft.Office.Interop.Outlook.MailItem
         Try
             emode = "OUT"
             Addtrace("emode :- " & emode)
@@ -224,13 +222,9 @@ Partial Public Class InspectorWrapper
                 apmid = ""
             End If
 
-            MsgItem = OpenedMailItem
-
-            HtmlBody = ""
             email = getAddress()
             sname = G_F_GetCurrentUser()
 
-            MsgItem = Nothing
             For Each Attmnts In Globals.ThisAddIn.Application.ActiveInspector().CurrentItem.Attachments
                 Addtrace("Attachment is - " & Attmnts.FileName.Replace(" ", "_"))
                 If atmnts = "" Then
@@ -441,10 +435,7 @@ Partial Public Class InspectorWrapper
         Dim thProgress As Thread = New Thread(New ThreadStart(AddressOf ShowProgressBar))
         Dim SpaceInTag() As String
         Dim cntFlag As String = ""
-        Dim result As Integer
-        Dim ref As Object
         Dim sfMail As Object
-        Dim tmpobj As Object
         Dim str1 As String
 
         If CurrentInsp.CurrentItem.MessageClass = "REPORT.IPM.Note.NDR" Then
@@ -457,15 +448,10 @@ Partial Public Class InspectorWrapper
             Addtrace("Error while instatiating Thread Obj - " & ex.Message)
         End Try
 
-        tmpobj = CurrentInsp.CurrentItem
-
-
         sfMail = CreateObject("Redemption.SafeMailItem")
-        ref = tmpobj
-        sfMail.Item = ref
-        result = 6619166
+        sfMail.Item = CurrentInsp.CurrentItem
 
-        str1 = sfMail.Fields(result)
+        str1 = sfMail.Fields(6619166)
 
         Try
             For cCount = 0 To ZalmeniaButtonNavigator.Count - 1
@@ -942,22 +928,15 @@ Partial Public Class InspectorWrapper
         subj = ""
 
         Try
-            Dim ref As Object
             Dim sfMail As Object
-            Dim tmpobj As Object
-            Dim result As Integer
             RstrLink = ""
             Dim Attachments As String = ""
 
-            tmpobj = CurrentInsp.CurrentItem
-
             sfMail = CreateObject("Redemption.SafeMailItem")
-            ref = tmpobj
-            sfMail.Item = ref
-            result = 6619166
+            sfMail.Item = CurrentInsp.CurrentItem
 
 
-            email = sfMail.Fields(result)
+            email = sfMail.Fields(6619166)
 
 
             With Globals.ThisAddIn.Application.ActiveInspector().CurrentItem
