@@ -318,13 +318,13 @@ Partial Public Class ExplorerColWrapper
             Dim idx As Integer
             Dim strid() As String
             For idx = 0 To ZalmeniaButtonNavigator.Count - 1
-                If ZalmeniaButtonNavigator.Item(idx).Attributes.GetNamedItem("label").Value = CType(Ctrl, Microsoft.Office.Core._CommandBarButton).Caption Then
+                If ZalmeniaButtonNavigator.Item(idx).Attributes.GetNamedItem("label").Value = Ctrl.Caption Then
                     strLink = ZalmeniaButtonNavigator.Item(idx).Attributes.GetNamedItem("content").Value
                     Exit For
                 End If
             Next
 
-            strid = CType(Ctrl, Microsoft.Office.Core._CommandBarButton).Tag.ToString().Split(":")
+            strid = Ctrl.Tag.ToString().Split(":")
             Dim isErr As Boolean = False
             '''''''''''''''''''' Check Users/Folder''''''''''''''''''''''
             If strid(0) = "1001" OrElse strid(0) = "1002" OrElse strid(0) = "1003" OrElse strid(0) = "1004" Then
@@ -817,7 +817,7 @@ after0:             Dim wb As New System.Net.WebClient
     Private Sub EnableAllActionButtons()
         If myActionsButtons IsNot Nothing Then
             For idx As Integer = 0 To myActionsButtons.GetUpperBound(0)
-                CType(myActionsButtons(idx), Microsoft.Office.Core._CommandBarButton).Enabled = True
+                myActionsButtons(idx).Enabled = True
             Next
         End If
     End Sub
@@ -825,7 +825,7 @@ after0:             Dim wb As New System.Net.WebClient
         If myActionsButtons Is Nothing Then Exit Sub
         For idx As Integer = 0 To myActionsButtons.GetUpperBound(0)
             If ZalmeniaButtonNavigator.Item(idx).Attributes.GetNamedItem("content").Value <> "2" Then
-                CType(myActionsButtons(idx), Microsoft.Office.Core._CommandBarButton).Enabled = False
+                myActionsButtons(idx).Enabled = False
             End If
         Next
 
@@ -835,7 +835,7 @@ after0:             Dim wb As New System.Net.WebClient
     Private Sub DisableAllActionButtonsForFolder()
         If myActionsButtons Is Nothing Then Exit Sub
         For idx As Integer = 0 To myActionsButtons.GetUpperBound(0)
-            CType(myActionsButtons(idx), Microsoft.Office.Core._CommandBarButton).Enabled = False
+            myActionsButtons(idx).Enabled = False
         Next
 
 

@@ -495,7 +495,7 @@ Partial Public Class InspectorWrapper
                 thProgress.Start()
                 thProgress.IsBackground = True
 
-                tempMsgId = CType(CurrentInsp.CurrentItem, Outlook.MailItem).EntryID.ToString.Substring(CType(CType(CurrentInsp.CurrentItem, Outlook.MailItem).EntryID.Length / 2, Integer))
+                tempMsgId = CType(CurrentInsp.CurrentItem, Outlook.MailItem).EntryID.ToString.Substring(CType(CurrentInsp.CurrentItem, Outlook.MailItem).EntryID.Length / 2)
 
                 Dim strResponse2 As String = ""
                 Dim wbClient2 As WebClient = New WebClient()
@@ -892,14 +892,14 @@ Partial Public Class InspectorWrapper
                 End If
             Next
             If Not strTo = "" Then
-                If CStr(strTo(strTo.Length - 1)) = ";" Then
+                If strTo(strTo.Length - 1) = ";" Then
                     strTo = strTo.Substring(0, strTo.Length - 1)
                 End If
                 emailDtls1 = "$email_to='" & EscapePhpLiteral(strTo) & "'; " & vbNewLine
             End If
 
             If Not emailCC = "" Then
-                If CStr(emailCC(emailCC.Length - 1)) = ";" Then
+                If emailCC(emailCC.Length - 1) = ";" Then
                     emailCC = emailCC.Substring(0, emailCC.Length - 1)
                 End If
                 emailDtls1 = emailDtls1 & "$email_cc='" & EscapePhpLiteral(emailCC) & "'; " & vbNewLine

@@ -69,19 +69,11 @@ Namespace Microsoft.Office.Core
         End Function
     End Class
 
-    Public Interface _CommandBarButton
-        Property Caption As String
-        Property Tag As String
-        Property Enabled As Boolean
-    End Interface
-
     Public Class CommandBarControl
-        Implements _CommandBarButton
-
         Friend owner As CommandBarControls
-        Public Property Caption As String = "" Implements _CommandBarButton.Caption
-        Public Property Tag As String = "" Implements _CommandBarButton.Tag
-        Public Property Enabled As Boolean = True Implements _CommandBarButton.Enabled
+        Public Property Caption As String = ""
+        Public Property Tag As String = ""
+        Public Property Enabled As Boolean = True
 
         Public Sub Delete()
             owner.list.Remove(Me)
