@@ -672,10 +672,10 @@ after0:             Dim wb As New System.Net.WebClient
 
             Dim rcpts As Outlook.Recipients = olMail.Recipients
             For i = 1 To rcpts.Count
-                If rcpts.Item(i).Type = 1 Then
+                If rcpts.Item(i).Type = Outlook.OlMailRecipientType.olTo Then
                     toRcpts = toRcpts & rcpts.Item(i).AddressEntry.Address & ";"
 
-                ElseIf rcpts.Item(i).Type = 2 Then
+                ElseIf rcpts.Item(i).Type = Outlook.OlMailRecipientType.olCC Then
                     ccs = ccs & rcpts.Item(i).Address & ";"
                 End If
             Next

@@ -114,7 +114,7 @@ Partial Public Class InspectorWrapper
             If Not ProfileButtonNavigator1 Is Nothing Then
                 GenerateProfileButtons1(ProfileButtonNavigator1)
             Else
-                MsgBox("There are no buttons for this profile", 64, "Zalmenia")
+                MsgBox("There are no buttons for this profile", MsgBoxStyle.Information, "Zalmenia")
             End If
 
         Catch ex As Exception
@@ -275,7 +275,7 @@ Partial Public Class InspectorWrapper
         Try
             If Not File.Exists(CUAppDATA + "\Zalmenia\zalmenia_config.xml") Then
                 My.Computer.FileSystem.CopyFile(AppPath & "zalmenia_config.xml", CUAppDATA + "\Zalmenia\zalmenia_config.xml", True)
-                MsgBox("Technical problem occured. " & vbNewLine & "Outlook is closing. Please open it again.", 16, "Zalmenia Inc")
+                MsgBox("Technical problem occured. " & vbNewLine & "Outlook is closing. Please open it again.", MsgBoxStyle.Critical, "Zalmenia Inc")
                 CType(Globals.ThisAddIn.Application, Outlook._Application).Quit()
                 Exit Function
             End If
@@ -484,11 +484,11 @@ Partial Public Class InspectorWrapper
                         mFrm.Visible = False
                     End If
                 Else
-                    MsgBox("Please specify the URL in option dialog.", 64, "Zalmenia")
+                    MsgBox("Please specify the URL in option dialog.", MsgBoxStyle.Information, "Zalmenia")
                 End If
             Else
                 If Globals.ThisAddIn.Application.ActiveInspector().CurrentItem.messageclass = "REPORT.IPM.Note.NDR" Then 'NDR - message class
-                    MsgBox("This is not standard email message.", 64, "Zalmenia")
+                    MsgBox("This is not standard email message.", MsgBoxStyle.Information, "Zalmenia")
                     Exit Sub
                 End If
 
@@ -640,7 +640,7 @@ Partial Public Class InspectorWrapper
 
                 Try
                     If Globals.ThisAddIn.Application.ActiveInspector().CurrentItem.messageclass = "REPORT.IPM.Note.NDR" Then 'NDR - message class
-                        MsgBox("This is not standard email message.", 64, "Zalmenia")
+                        MsgBox("This is not standard email message.", MsgBoxStyle.Information, "Zalmenia")
                         Exit Sub
                     End If
                     SpaceInTag = Ctrl.Tag.ToString.Split(":")
@@ -708,7 +708,7 @@ Partial Public Class InspectorWrapper
                                             Dim arrRes2 As Byte() = wbClient.UploadFile(strURLMsg, "POST", tmpFldr & "\Zalmenia\mail_details.php")
                                             strOutput2 = System.Text.Encoding.UTF8.GetString(arrRes2, 0, arrRes2.Length).Trim()
                                         Else
-                                            MsgBox("Please provide valid URL in the Options pop-up", 64, "Zalmenia")
+                                            MsgBox("Please provide valid URL in the Options pop-up", MsgBoxStyle.Information, "Zalmenia")
                                         End If
                                     Catch ex As Exception
                                         MessageBox.Show("Error while sending emails to server." & vbNewLine & "Details: " & ex.Message, "Zalmenia")
@@ -773,10 +773,10 @@ Partial Public Class InspectorWrapper
                         mFrm.Visible = False
 
                     Else
-                        MsgBox("Please specify the URL in option dialog.", 64, "Zalmenia")
+                        MsgBox("Please specify the URL in option dialog.", MsgBoxStyle.Information, "Zalmenia")
                     End If
                 Catch ex As Exception
-                    MsgBox("Error occured while opening Browser. Please try again. " & vbNewLine & ex.Message, 64, "Zalmenia")
+                    MsgBox("Error occured while opening Browser. Please try again. " & vbNewLine & ex.Message, MsgBoxStyle.Information, "Zalmenia")
                     Addtrace("aUrl : " & HideKey(aUrl))
                 End Try
             End If
