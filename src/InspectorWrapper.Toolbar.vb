@@ -8,12 +8,12 @@ Partial Public Class InspectorWrapper
     ''' </summary>
     Private Sub CreateToolbarForReadMail(ByVal insp As Microsoft.Office.Interop.Outlook.Inspector)
         If Not ReadXml() Then Exit Sub
-        tempComandBar = AddZalmeniaBar(insp.CommandBars, strZalmeNia, OptionDropDown, customizeBtn1, Shwabtbtn)
-        AddHandler customizeBtn1.Click, AddressOf OptionButton_Click
+        ZalmeniaBar = AddZalmeniaBar(insp.CommandBars, strZalmeNia, OptionDropDown, customizeBtn, Shwabtbtn)
+        AddHandler customizeBtn.Click, AddressOf OptionButton_Click
         AddHandler Shwabtbtn.Click, AddressOf showabout
-        profileButtons1 = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
-        myActionsButtons1 = AddActionButtons(tempComandBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClickIns)
-        tempComandBar.Visible = True
+        profileButtons = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
+        myActionsButtons = AddActionButtons(ZalmeniaBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClickIns)
+        ZalmeniaBar.Visible = True
     End Sub
 
     Private Sub ProfileButton_Click(ByVal Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
@@ -23,22 +23,22 @@ Partial Public Class InspectorWrapper
     ''' <summary>
     ''' Replaces the action buttons with those of the list.
     ''' </summary>
-    Private Sub GenerateProfileButtons1(ByVal buttons As System.Xml.XmlNodeList)
-        For Each btn As CommandBarButton In myActionsButtons1
+    Private Sub GenerateProfileButtons(ByVal buttons As System.Xml.XmlNodeList)
+        For Each btn As CommandBarButton In myActionsButtons
             btn.Delete()
         Next
-        myActionsButtons1 = AddActionButtons(tempComandBar, buttons, AddressOf ActionButtonClickIns)
+        myActionsButtons = AddActionButtons(ZalmeniaBar, buttons, AddressOf ActionButtonClickIns)
     End Sub
 
     ''' <summary>
     ''' Removes what CreateToolbarForReadMail made, so that it can build the bar again.
     ''' </summary>
-    Private Function JustRemoveToolbar1() As Boolean
-        tempComandBar.Delete()
+    Private Function JustRemoveToolbar() As Boolean
+        ZalmeniaBar.Delete()
         Return True
     End Function
 
-    Private Sub RemoveToolbar1()
-        JustRemoveToolbar1()
+    Private Sub RemoveToolbar()
+        JustRemoveToolbar()
     End Sub
 End Class

@@ -12,21 +12,21 @@ Partial Public Class InspectorWrapper
     Private WithEvents CurrentMail As Microsoft.Office.Interop.Outlook.MailItem = Nothing
 
     Dim _intID As Integer
-    Dim tempComandBar As Microsoft.Office.Core.CommandBar
+    Dim ZalmeniaBar As Microsoft.Office.Core.CommandBar
     Dim strZalmeNia As String = "Zalmenia Inc."
     Dim myActionsButtonsRead() As Microsoft.Office.Core.CommandBarButton
     Shared ZalmeniaButtonNavigator As XmlNodeList
-    Shared ProfileButtonNavigator1 As XmlNodeList
+    Shared ProfileButtonNavigator As XmlNodeList
     Private WithEvents OpenedMailItem As Microsoft.Office.Interop.Outlook.MailItem
     Dim strLink As String
     Dim RstrLink As String
     Private WithEvents OptionDropDown As Microsoft.Office.Core.CommandBarPopup
     Private WithEvents zalmeniaCBControl As Microsoft.Office.Core.CommandBarControl
-    Dim customizeBtn1 As Microsoft.Office.Core.CommandBarButton
+    Dim customizeBtn As Microsoft.Office.Core.CommandBarButton
     Dim Shwabtbtn As Microsoft.Office.Core.CommandBarButton
-    Dim myActionsButtons1() As Microsoft.Office.Core.CommandBarButton
-    Dim profileButtons1() As Microsoft.Office.Core.CommandBarButton
-    Dim Application1 As Microsoft.Office.Interop.Outlook.Application = Globals.ThisAddIn.Application
+    Dim myActionsButtons() As Microsoft.Office.Core.CommandBarButton
+    Dim profileButtons() As Microsoft.Office.Core.CommandBarButton
+    Dim Application As Microsoft.Office.Interop.Outlook.Application = Globals.ThisAddIn.Application
     Dim flagCreated As Boolean
     Dim apmid1 As String = ""
     Dim progress As theProgress = New theProgress()
@@ -70,7 +70,7 @@ Partial Public Class InspectorWrapper
     'CurrentInsp_Close - Remove Office Toolbar:
     Private Sub CurrentInsp_Close() Handles CurrentInsp.Close
         On Error Resume Next
-        RemoveToolbar1()
+        RemoveToolbar()
         If Not CurrentMail Is Nothing Then
             CurrentMail = Nothing
         End If
@@ -87,7 +87,7 @@ Partial Public Class InspectorWrapper
     Public Sub CreateProfileBar(ByVal profile As String)
         Dim DomDoc1 As XmlDocument = New XmlDocument
         Dim DomDoc2 As XmlDocument = New XmlDocument
-        ProfileButtonNavigator1 = Nothing
+        ProfileButtonNavigator = Nothing
         Try
             Dim pNodeList As XmlNodeList
             Dim L1 As Integer
@@ -98,7 +98,7 @@ Partial Public Class InspectorWrapper
                 For L1 = 0 To pNodeList.Count - 1
                     If pNodeList(L1).Attributes.Item(1).Value = profile Then 'this is where getting profile names
                         ZalmeniaButtonNavigator = pNodeList(L1).SelectNodes("button")
-                        ProfileButtonNavigator1 = pNodeList(L1).SelectNodes("button")
+                        ProfileButtonNavigator = pNodeList(L1).SelectNodes("button")
                         Exit For
                     End If
                 Next
@@ -111,8 +111,8 @@ Partial Public Class InspectorWrapper
             DomDoc2 = Nothing
             DomDoc1 = Nothing
 
-            If Not ProfileButtonNavigator1 Is Nothing Then
-                GenerateProfileButtons1(ProfileButtonNavigator1)
+            If Not ProfileButtonNavigator Is Nothing Then
+                GenerateProfileButtons(ProfileButtonNavigator)
             Else
                 MsgBox("There are no buttons for this profile", MsgBoxStyle.Information, "Zalmenia")
             End If
@@ -254,7 +254,7 @@ Partial Public Class InspectorWrapper
             frmOption = Nothing
 
             If CFD = 1 Then
-                If JustRemoveToolbar1() Then
+                If JustRemoveToolbar() Then
                     If ReadXml() Then
                         CreateToolbarForReadMail(CurrentInsp)
                     Else
