@@ -7,9 +7,9 @@ Partial Public Class ExplorerColWrapper
     ''' the profiles, then the action buttons of the chosen profile.
     ''' </summary>
     Private Sub CreateToolbar()
-        ZalmeniaBar = AddZalmeniaBar(CurrentExplorer.CommandBars, strZalmeNia, OptionDropDown, customizeBtn, Shwabtbtn)
+        ZalmeniaBar = AddZalmeniaBar(CurrentExplorer.CommandBars, strZalmenia, OptionDropDown, customizeBtn, showAboutBtn)
         AddHandler customizeBtn.Click, AddressOf OptionButton_Click
-        AddHandler Shwabtbtn.Click, AddressOf showabout
+        AddHandler showAboutBtn.Click, AddressOf showabout
         profileButtons = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
         myActionsButtons = AddActionButtons(ZalmeniaBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClick)
         ZalmeniaBar.Visible = True

@@ -32,7 +32,7 @@ Partial Public Class ExplorerColWrapper
     Private WithEvents OptionDropDown As CommandBarPopup
     Private WithEvents zalmeniaCBControl As CommandBarControl
     Private customizeBtn As CommandBarButton
-    Private Shwabtbtn As CommandBarButton
+    Private showAboutBtn As CommandBarButton
     Private myActionsButtons() As CommandBarButton
 
     Private profileButtons() As CommandBarButton
@@ -44,7 +44,7 @@ Partial Public Class ExplorerColWrapper
 
     Private Application As Outlook.Application = Globals.ThisAddIn.Application
 
-    Dim strZalmeNia As String = "Zalmenia Inc."
+    Dim strZalmenia As String = "Zalmenia Inc."
 
     Private Shared ZalmeniaButtonNavigator As System.Xml.XmlNodeList
     Private Shared ProfileButtonNavigator As System.Xml.XmlNodeList

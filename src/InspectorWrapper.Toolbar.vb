@@ -8,9 +8,9 @@ Partial Public Class InspectorWrapper
     ''' </summary>
     Private Sub CreateToolbarForReadMail(ByVal insp As Microsoft.Office.Interop.Outlook.Inspector)
         If Not ReadXml() Then Exit Sub
-        ZalmeniaBar = AddZalmeniaBar(insp.CommandBars, strZalmeNia, OptionDropDown, customizeBtn, Shwabtbtn)
+        ZalmeniaBar = AddZalmeniaBar(insp.CommandBars, strZalmenia, OptionDropDown, customizeBtn, showAboutBtn)
         AddHandler customizeBtn.Click, AddressOf OptionButton_Click
-        AddHandler Shwabtbtn.Click, AddressOf showabout
+        AddHandler showAboutBtn.Click, AddressOf showabout
         profileButtons = AddProfileEntries(OptionDropDown, AddressOf ProfileButton_Click)
         myActionsButtons = AddActionButtons(ZalmeniaBar, ZalmeniaButtonNavigator, AddressOf ActionButtonClickIns)
         ZalmeniaBar.Visible = True

@@ -13,7 +13,7 @@ Partial Public Class InspectorWrapper
 
     Dim _intID As Integer
     Dim ZalmeniaBar As Microsoft.Office.Core.CommandBar
-    Dim strZalmeNia As String = "Zalmenia Inc."
+    Dim strZalmenia As String = "Zalmenia Inc."
     Dim myActionsButtonsRead() As Microsoft.Office.Core.CommandBarButton
     Shared ZalmeniaButtonNavigator As XmlNodeList
     Shared ProfileButtonNavigator As XmlNodeList
@@ -23,7 +23,7 @@ Partial Public Class InspectorWrapper
     Private WithEvents OptionDropDown As Microsoft.Office.Core.CommandBarPopup
     Private WithEvents zalmeniaCBControl As Microsoft.Office.Core.CommandBarControl
     Dim customizeBtn As Microsoft.Office.Core.CommandBarButton
-    Dim Shwabtbtn As Microsoft.Office.Core.CommandBarButton
+    Dim showAboutBtn As Microsoft.Office.Core.CommandBarButton
     Dim myActionsButtons() As Microsoft.Office.Core.CommandBarButton
     Dim profileButtons() As Microsoft.Office.Core.CommandBarButton
     Dim Application As Microsoft.Office.Interop.Outlook.Application = Globals.ThisAddIn.Application
