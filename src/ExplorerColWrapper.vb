@@ -185,10 +185,10 @@ Partial Public Class ExplorerColWrapper
                 If System.IO.File.Exists(CUAppDATA & "\Zalmenia\csaddin.xml") Then
                     Try
                         xmlProfile.Load(CUAppDATA & "\Zalmenia\csaddin.xml")
-                        Dim strstremail As String = xmlProfile.SelectSingleNode("//URL").InnerText
-                        strUrl = strstremail
-                        If strstremail.StartsWith("http://") Then strUrl = strstremail.Substring(7, strstremail.Length - 7)
-                        If strstremail.StartsWith("https://") Then strUrl = strstremail.Substring(8)
+                        Dim strSavedUrl As String = xmlProfile.SelectSingleNode("//URL").InnerText
+                        strUrl = strSavedUrl
+                        If strSavedUrl.StartsWith("http://") Then strUrl = strSavedUrl.Substring(7, strSavedUrl.Length - 7)
+                        If strSavedUrl.StartsWith("https://") Then strUrl = strSavedUrl.Substring(8)
                         uname = Decrypt(xmlProfile.SelectSingleNode("//user").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
                         pkey = Decrypt(xmlProfile.SelectSingleNode("//Password").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
                         cmpcd = Decrypt(xmlProfile.SelectSingleNode("//CompanyID").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
@@ -325,11 +325,11 @@ Partial Public Class ExplorerColWrapper
             Next
 
             strid = Ctrl.Tag.ToString().Split(":")
-            Dim isErr As Boolean = False
+            Dim flgUC As Boolean = False
             '''''''''''''''''''' Check Users/Folder''''''''''''''''''''''
             If strid(0) = "1001" OrElse strid(0) = "1002" OrElse strid(0) = "1003" OrElse strid(0) = "1004" Then
                 strLink = 1
-                isErr = True
+                flgUC = True
 
             End If
 
@@ -541,7 +541,7 @@ after0:             Dim wb As New System.Net.WebClient
 
                             Dim sendall As String = ""
                             Try
-                                If isErr = True Then
+                                If flgUC = True Then
                                     If IO.File.Exists(tmpFldr & "\Zalmenia\mail_details.php") Then IO.File.Delete(tmpFldr & "\Zalmenia\mail_details.php")
                                     IO.File.AppendAllText(tmpFldr & "\Zalmenia\mail_details.php", "<?php " & vbCrLf)
                                     Dim recptns As String = GetRecipientsFromMail(CurrentExplorer.Selection.Item(1))

@@ -29,14 +29,14 @@ Public Class ExplorerHelperClass
         ExplWrap = Nothing
 
     End Function
-    Public Sub KillExpl(ByVal intID As Integer, ByVal inspWrap As ExplorerColWrapper)
+    Public Sub KillExpl(ByVal intID As Integer, ByVal explorerWrap As ExplorerColWrapper)
         Try
             Dim ExplWrap As ExplorerColWrapper
             ExplWrap = ExplorerList(CStr(intID))
             If ExplWrap Is Nothing = False Then
                 ' Compared by reference, so the entry is removed only if it is the very wrapper
                 ' passed in; a different wrapper stored under the same key stays.
-                If ExplWrap Is inspWrap Then
+                If ExplWrap Is explorerWrap Then
                     ExplorerList.Remove(CStr(intID))
                 End If
             End If

@@ -291,17 +291,17 @@ Partial Public Class InspectorWrapper
 
                 If File.Exists(CUAppDATA + "\Zalmenia\csaddin.xml") Then
                     Try
-                        Dim strurrlXml As String
+                        Dim strSavedUrl As String
 
                         XmlDoc.Load(CUAppDATA + "\Zalmenia\csaddin.xml")
 
-                        strurrlXml = XmlDoc.SelectSingleNode("//URL").InnerText
-                        strUrl = strurrlXml
+                        strSavedUrl = XmlDoc.SelectSingleNode("//URL").InnerText
+                        strUrl = strSavedUrl
 
-                        If strurrlXml.StartsWith("http://") Then
-                            strUrl = strurrlXml.Substring(7, strurrlXml.Length - 7)
-                        ElseIf strurrlXml.StartsWith("https://") Then
-                            strUrl = strurrlXml.Substring(8)
+                        If strSavedUrl.StartsWith("http://") Then
+                            strUrl = strSavedUrl.Substring(7, strSavedUrl.Length - 7)
+                        ElseIf strSavedUrl.StartsWith("https://") Then
+                            strUrl = strSavedUrl.Substring(8)
                         End If
 
                         uname = Decrypt(XmlDoc.SelectSingleNode("//user").InnerText, "ENCRYPTION_KEY_PLACEHOLDER")
@@ -433,7 +433,7 @@ Partial Public Class InspectorWrapper
         Dim tempMsgId As String = ""
 
         Dim thProgress As Thread = New Thread(New ThreadStart(AddressOf ShowProgressBar))
-        Dim SpaceInTag() As String
+        Dim tagParts() As String
         Dim cntFlag As String = ""
         Dim sfMail As Object
         Dim str1 As String
@@ -460,21 +460,21 @@ Partial Public Class InspectorWrapper
                     Exit For
                 End If
             Next
-            SpaceInTag = Ctrl.Tag.ToString.Split(":")
+            tagParts = Ctrl.Tag.ToString.Split(":")
             Dim flgUC As Boolean = False
-            If SpaceInTag(0) = "1001" OrElse SpaceInTag(0) = "1002" OrElse SpaceInTag(0) = "1003" OrElse SpaceInTag(0) = "1004" Then
+            If tagParts(0) = "1001" OrElse tagParts(0) = "1002" OrElse tagParts(0) = "1003" OrElse tagParts(0) = "1004" Then
                 cntFlag = 1
                 flgUC = True
             End If
             If cntFlag = "2" Then
                 Dim sTag As String = Ctrl.Tag.ToString
-                SpaceInTag = sTag.Split(":")
+                tagParts = sTag.Split(":")
                 RstrLink = ""
                 If strUrl IsNot Nothing AndAlso strUrl <> "" Then
                     If sec_soket = "1" Then
-                        RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & SpaceInTag(0) & "&cntFlag=" & cntFlag & "&emailid=" & WebUtility.UrlEncode(str1)
+                        RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & tagParts(0) & "&cntFlag=" & cntFlag & "&emailid=" & WebUtility.UrlEncode(str1)
                     Else
-                        RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & SpaceInTag(0) & "&cntFlag=" & cntFlag & "&emailid=" & WebUtility.UrlEncode(str1)
+                        RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" + "IN" & "&cmpcd=" + WebUtility.UrlEncode(cmpcd) & "&uname=" + WebUtility.UrlEncode(uname) & "&pkey=" + WebUtility.UrlEncode(pkey) & "&apmid=" & tagParts(0) & "&cntFlag=" & cntFlag & "&emailid=" & WebUtility.UrlEncode(str1)
                     End If
                     If RstrLink <> "" And Not RstrLink Is Nothing Then
                         msgId = RstrLink
@@ -643,9 +643,9 @@ Partial Public Class InspectorWrapper
                         MsgBox("This is not standard email message.", MsgBoxStyle.Information, "Zalmenia")
                         Exit Sub
                     End If
-                    SpaceInTag = Ctrl.Tag.ToString.Split(":")
+                    tagParts = Ctrl.Tag.ToString.Split(":")
 
-                    CreateLinkWithAtts(SpaceInTag(0))
+                    CreateLinkWithAtts(tagParts(0))
 
                     If RstrLink <> "" And Not RstrLink Is Nothing Then
                         aUrl = RstrLink & "&mailId=" & tempMsgId & "&cntFlag=" & cntFlag

@@ -1,10 +1,10 @@
 Public Class ZalmeniaBrowser
     Dim progress As theProgress
-    Dim abc As System.Threading.Thread = Nothing
+    Dim progressThread As System.Threading.Thread = Nothing
     Private Sub ZalmeniaBrowser_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
-            abc = New System.Threading.Thread(AddressOf ShowProgressBar)
-            abc.Start()
+            progressThread = New System.Threading.Thread(AddressOf ShowProgressBar)
+            progressThread.Start()
 
         Catch ex As Exception
             MsgBox("Threading Error :" & ex.StackTrace & ex.Message)
@@ -17,14 +17,14 @@ Public Class ZalmeniaBrowser
     End Sub
 
     Private Sub WebBrowser1_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowser1.DocumentCompleted
-        abc.Abort()
+        progressThread.Abort()
 
         If (Not (WebBrowser1.DocumentTitle Is Nothing)) AndAlso WebBrowser1.DocumentTitle <> "" Then
             Me.Text = WebBrowser1.DocumentTitle
         End If
     End Sub
     Private Sub ZalmeniaBrowser_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
-        abc.Abort()
+        progressThread.Abort()
     End Sub
     Private Sub WebBrowser1_NewWindow(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles WebBrowser1.NewWindow
 
