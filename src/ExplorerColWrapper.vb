@@ -360,7 +360,7 @@ Partial Public Class ExplorerColWrapper
             Eid = CurrentExplorer.Selection.Item(1).EntryID.ToString
             Eid = Eid.Substring((Eid.Length / 2))
 
-            Dim checkFlad As String = ""
+            Dim checkFlag As String = ""
             Dim strChkUrl As String = ""
             '''''''''''''''''Check Folder Start''''''''''''''''''''''
             Dim wb1 As New System.Net.WebClient
@@ -380,7 +380,7 @@ Partial Public Class ExplorerColWrapper
                     Dim pBytes1() As Byte = System.Text.ASCIIEncoding.ASCII.GetBytes(pval1)
                     Dim respByt1() As Byte
                     respByt1 = wb1.UploadData(strChkUrl, "POST", pBytes1)
-                    checkFlad = System.Text.ASCIIEncoding.ASCII.GetString(respByt1).Trim
+                    checkFlag = System.Text.ASCIIEncoding.ASCII.GetString(respByt1).Trim
                 Else
                     MessageBox.Show("Please provide valid URL in the Options pop-up", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     Return
@@ -399,7 +399,7 @@ Partial Public Class ExplorerColWrapper
                     MessageBox.Show("Couldn't connect to Zalmenia." & vbNewLine & ex.Message)
                 End If
                 Addtrace("ERROR WHILE CHK_FLDR - " & ex.Message)
-                Addtrace("Web Output: " & checkFlad)
+                Addtrace("Web Output: " & checkFlag)
                 flagNoFolder = True
                 Exit Sub
 
@@ -408,7 +408,7 @@ Partial Public Class ExplorerColWrapper
                 wb1 = Nothing
             End Try
 
-            If checkFlad = "0" Then
+            If checkFlag = "0" Then
 
                 '''''''''''''''''''''''''''''Attachments''''''''''''''''''''''''
                 Dim atch As Outlook.Attachment
@@ -438,7 +438,7 @@ after0:             Dim wb As New System.Net.WebClient
                     If chkattach = False Then
                         Try
                             If afilename <> "" And IO.File.Exists(afilename) = True Then
-                                checkFlad = ""
+                                checkFlag = ""
                                 If strUrl <> "" Then
                                     If sec_soket = "1" Then
                                         outp = "https://" & strUrl & "/zalmenia/outlook/file_upload.php?mailId=" & Eid
@@ -449,9 +449,9 @@ after0:             Dim wb As New System.Net.WebClient
 
                                     wb.Headers.Add("Content-Type", "binary/octet-stream")
                                     Dim resp1 As Byte() = wb.UploadFile(outp, "POST", afilename)
-                                    checkFlad = System.Text.ASCIIEncoding.ASCII.GetString(resp1).Trim
+                                    checkFlag = System.Text.ASCIIEncoding.ASCII.GetString(resp1).Trim
 
-                                    If checkFlad.Trim <> "1" Then Addtrace("Attachments not processed. Upload check: " & checkFlad)
+                                    If checkFlag.Trim <> "1" Then Addtrace("Attachments not processed. Upload check: " & checkFlag)
                                 Else
 
                                     MessageBox.Show("Please provide valid URL in the Options pop-up", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -462,7 +462,7 @@ after0:             Dim wb As New System.Net.WebClient
 
                         Catch ex As Exception
                             Addtrace("ERROR OCCURED WHILE UPLOADING ATTACHMENTS - " & ex.Message)
-                            Addtrace("Web Output: " & checkFlad)
+                            Addtrace("Web Output: " & checkFlag)
                             flgAtchs = True
                         Finally
                             Try
@@ -591,26 +591,26 @@ after0:             Dim wb As New System.Net.WebClient
 
                         Try
                             Dim theMailItem As Outlook.MailItem = CurrentExplorer.Selection.Item(1)
-                            Dim st As New Redemption.SafeMailItem
-                            st.Item = theMailItem
-                            Dim outh As String = ""
+                            Dim sfItem As New Redemption.SafeMailItem
+                            sfItem.Item = theMailItem
+                            Dim internetHeaders As String = ""
                             Try
-                                outh = st.Fields(&H7D001E) 'PR_TRANSPORT_MESSAGE_HEADERS
+                                internetHeaders = sfItem.Fields(&H7D001E) 'PR_TRANSPORT_MESSAGE_HEADERS
                             Catch ex As Exception
                                 MessageBox.Show("Redemption libraries might not have registered correctly." & vbNewLine & "Please try after reinstalling.", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Information)
                                 Addtrace("Error while getting internet headers. Details: " & ex.Message)
                             End Try
 
-                            If outh <> "" Then
-                                Dim aa As String() = outh.Split(vbCrLf)
-                                Dim a As String
-                                For Each a In aa
-                                    If a.Contains("JOBID") OrElse a.Contains("RECID") Then
-                                        Dim sp() As String = a.Split(":")
-                                        If sp(0).Trim = "JOBID" Then
-                                            OpenBrow += "&JBCID=" & System.Net.WebUtility.UrlEncode(sp(1).Trim)
-                                        ElseIf sp(0).Trim = "RECID" Then
-                                            OpenBrow += "&RECID=" & System.Net.WebUtility.UrlEncode(sp(1).Trim)
+                            If internetHeaders <> "" Then
+                                Dim headerCollection As String() = internetHeaders.Split(vbCrLf)
+                                Dim header As String
+                                For Each header In headerCollection
+                                    If header.Contains("JOBID") OrElse header.Contains("RECID") Then
+                                        Dim hdrParts() As String = header.Split(":")
+                                        If hdrParts(0).Trim = "JOBID" Then
+                                            OpenBrow += "&JBCID=" & System.Net.WebUtility.UrlEncode(hdrParts(1).Trim)
+                                        ElseIf hdrParts(0).Trim = "RECID" Then
+                                            OpenBrow += "&RECID=" & System.Net.WebUtility.UrlEncode(hdrParts(1).Trim)
                                         End If
                                     End If
                                 Next
@@ -648,11 +648,11 @@ after0:             Dim wb As New System.Net.WebClient
             Catch ex As Exception
                 Addtrace("EXPL_ERR_ABORT_THRD: " & ex.Message)
             End Try
-            Dim tt As String = ""
-            If flagNoFolder = True Then tt = tt & "Error occured while checking for folder in server." & vbNewLine
-            If chkattach = True Then tt = tt & "Error occured while getting attachments" & vbNewLine
-            If flgAtchs = True Then tt = tt & "Error occured while uploading attachments." & vbNewLine
-            If tt <> "" Then MessageBox.Show(tt, "Zalmenia")
+            Dim errStr As String = ""
+            If flagNoFolder = True Then errStr = errStr & "Error occured while checking for folder in server." & vbNewLine
+            If chkattach = True Then errStr = errStr & "Error occured while getting attachments" & vbNewLine
+            If flgAtchs = True Then errStr = errStr & "Error occured while uploading attachments." & vbNewLine
+            If errStr <> "" Then MessageBox.Show(errStr, "Zalmenia")
             flagNoFolder = False
             chkattach = False
             flgAtchs = False
@@ -762,7 +762,7 @@ after0:             Dim wb As New System.Net.WebClient
 
         Dim mode As String = "IN"
 
-        Dim strda As String = ""
+        Dim email As String = ""
 
         Dim fromName As String = ""
 
@@ -774,31 +774,31 @@ after0:             Dim wb As New System.Net.WebClient
 
             mlItm = CurrentExplorer.Selection.Item(1)
 
-            Dim Sjt As String = ""
+            Dim subj As String = ""
 
             With CurrentExplorer.Selection.Item(1)
-                Sjt = .Subject
-                strda = .SenderEmailAddress
+                subj = .Subject
+                email = .SenderEmailAddress
                 fromName = .SenderName
 
             End With
 
-            If Sjt.Contains("'") Then Sjt = Sjt.Replace("'", "/@$")
-            If Sjt.Contains("#") Then Sjt = Sjt.Replace("#", "@*$")
-            If Sjt.Contains("(") Then Sjt = Sjt.Replace("(", "*@*")
-            If Sjt.Contains(")") Then Sjt = Sjt.Replace(")", "@*@")
-            If Sjt.Contains("&") Then Sjt = Sjt.Replace("&", "$*^")
-            If Sjt.Contains("%") Then Sjt = Sjt.Replace("%", "@**$")
-            If Sjt.Contains("+") Then Sjt = Sjt.Replace("+", "/$@")
-            If Sjt.Contains("\") Then Sjt = Sjt.Replace("\", "$@*")
-            If Sjt.Contains(Chr(34)) Then Sjt = Sjt.Replace(Chr(34), "$qt$")
+            If subj.Contains("'") Then subj = subj.Replace("'", "/@$")
+            If subj.Contains("#") Then subj = subj.Replace("#", "@*$")
+            If subj.Contains("(") Then subj = subj.Replace("(", "*@*")
+            If subj.Contains(")") Then subj = subj.Replace(")", "@*@")
+            If subj.Contains("&") Then subj = subj.Replace("&", "$*^")
+            If subj.Contains("%") Then subj = subj.Replace("%", "@**$")
+            If subj.Contains("+") Then subj = subj.Replace("+", "/$@")
+            If subj.Contains("\") Then subj = subj.Replace("\", "$@*")
+            If subj.Contains(Chr(34)) Then subj = subj.Replace(Chr(34), "$qt$")
 
             If strUrl IsNot Nothing Or strUrl <> "" Then
                 If sec_soket = "1" Then
-                    RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & System.Net.WebUtility.UrlEncode(strda) & "&sname=" & System.Net.WebUtility.UrlEncode(fromName) & "&subj=" & System.Net.WebUtility.UrlEncode(Sjt)
+                    RstrLink = "https://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & System.Net.WebUtility.UrlEncode(email) & "&sname=" & System.Net.WebUtility.UrlEncode(fromName) & "&subj=" & System.Net.WebUtility.UrlEncode(subj)
 
                 Else
-                    RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & System.Net.WebUtility.UrlEncode(strda) & "&sname=" & System.Net.WebUtility.UrlEncode(fromName) & "&subj=" & System.Net.WebUtility.UrlEncode(Sjt)
+                    RstrLink = "http://" & strUrl & strUrlFromXml & "emode=" & mode & "&cmpcd=" & System.Net.WebUtility.UrlEncode(cmpcd) & "&uname=" & System.Net.WebUtility.UrlEncode(uname) & "&pkey=" & System.Net.WebUtility.UrlEncode(pkey) & "&apmid=" & Ctlid & "&email=" & System.Net.WebUtility.UrlEncode(email) & "&sname=" & System.Net.WebUtility.UrlEncode(fromName) & "&subj=" & System.Net.WebUtility.UrlEncode(subj)
                 End If
 
             End If

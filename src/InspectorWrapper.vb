@@ -85,31 +85,31 @@ Partial Public Class InspectorWrapper
     End Sub
 
     Public Sub CreateProfileBar(ByVal profile As String)
-        Dim DomDoc1 As XmlDocument = New XmlDocument
-        Dim DomDoc2 As XmlDocument = New XmlDocument
+        Dim configDoc As XmlDocument = New XmlDocument
+        Dim profileDoc As XmlDocument = New XmlDocument
         ProfileButtonNavigator = Nothing
         Try
             Dim pNodeList As XmlNodeList
-            Dim L1 As Integer
+            Dim i As Integer
 
-            DomDoc1.Load(CUAppDATA + "\Zalmenia\zalmenia_config.xml")
-            pNodeList = DomDoc1.SelectNodes("//outlookProfiles/profile")
+            configDoc.Load(CUAppDATA + "\Zalmenia\zalmenia_config.xml")
+            pNodeList = configDoc.SelectNodes("//outlookProfiles/profile")
             If pNodeList.Count > 0 Then
-                For L1 = 0 To pNodeList.Count - 1
-                    If pNodeList(L1).Attributes.Item(1).Value = profile Then 'this is where getting profile names
-                        ZalmeniaButtonNavigator = pNodeList(L1).SelectNodes("button")
-                        ProfileButtonNavigator = pNodeList(L1).SelectNodes("button")
+                For i = 0 To pNodeList.Count - 1
+                    If pNodeList(i).Attributes.Item(1).Value = profile Then 'this is where getting profile names
+                        ZalmeniaButtonNavigator = pNodeList(i).SelectNodes("button")
+                        ProfileButtonNavigator = pNodeList(i).SelectNodes("button")
                         Exit For
                     End If
                 Next
             End If
 
-            DomDoc2.Load(CUAppDATA + "\Zalmenia\csaddin.xml")
-            DomDoc2.SelectSingleNode("//Profile").InnerText = profile
-            DomDoc2.Save(CUAppDATA + "\Zalmenia\csaddin.xml")
+            profileDoc.Load(CUAppDATA + "\Zalmenia\csaddin.xml")
+            profileDoc.SelectSingleNode("//Profile").InnerText = profile
+            profileDoc.Save(CUAppDATA + "\Zalmenia\csaddin.xml")
 
-            DomDoc2 = Nothing
-            DomDoc1 = Nothing
+            profileDoc = Nothing
+            configDoc = Nothing
 
             If Not ProfileButtonNavigator Is Nothing Then
                 GenerateProfileButtons(ProfileButtonNavigator)
@@ -120,8 +120,8 @@ Partial Public Class InspectorWrapper
         Catch ex As Exception
             MessageBox.Show("Error while getting values for profile bar." & vbNewLine & ex.Message, "Zalmenia")
         Finally
-            DomDoc2 = Nothing
-            DomDoc1 = Nothing
+            profileDoc = Nothing
+            configDoc = Nothing
         End Try
 
     End Sub

@@ -64,19 +64,19 @@ Public NotInheritable Class ZalmeniaAbout
     Dim latest As System.Version
     Dim current As System.Version
     Dim WebClient As New System.Net.WebClient
-    Dim r As String
-    Dim s As String
-    Dim u As String
+    Dim currentText As String
+    Dim latestText As String
+    Dim versionUrl As String
     Try
-      r = My.Application.Info.Version.ToString
-      u = "http://updates.example/support/downloads/Version.txt"
+      currentText = My.Application.Info.Version.ToString
+      versionUrl = "http://updates.example/support/downloads/Version.txt"
       If System.IO.File.Exists(tmpFldr & "\Zalmenia\version.txt") Then
         System.IO.File.Delete(tmpFldr & "\Zalmenia\version.txt")
       End If
-      WebClient.DownloadFile(u, tmpFldr & "\Zalmenia\version.txt")
-      s = System.IO.File.ReadAllText(tmpFldr & "\Zalmenia\version.txt")
-      latest = New System.Version(s.Trim)
-      current = New System.Version(r)
+      WebClient.DownloadFile(versionUrl, tmpFldr & "\Zalmenia\version.txt")
+      latestText = System.IO.File.ReadAllText(tmpFldr & "\Zalmenia\version.txt")
+      latest = New System.Version(latestText.Trim)
+      current = New System.Version(currentText)
 
       If latest > current Then
         Dim ConfirmDialog As DialogResult
