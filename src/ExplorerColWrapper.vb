@@ -308,7 +308,6 @@ Partial Public Class ExplorerColWrapper
         End If
 
         Dim address = CurrentExplorer.Selection
-        address = CurrentExplorer.Selection
 
         For i As Integer = 1 To address.Count
             strAddr = address.Item(i).SenderEmailAddress

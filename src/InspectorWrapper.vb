@@ -988,8 +988,8 @@ Partial Public Class InspectorWrapper
             End If
         Catch ex As Exception
             MessageBox.Show("Exception occurred while creating link for Zalmenia. ", "Zalmenia", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-            AddTrace("Exception occurred in CreateLinkWithAtts - " & ex.Message)
-            AddTrace("CREATED LINK : " & HideKey(RstrLink))
+            Addtrace("Exception occurred in CreateLinkWithAtts - " & ex.Message)
+            Addtrace("CREATED LINK : " & HideKey(RstrLink))
         Finally
         End Try
     End Sub

@@ -14,9 +14,9 @@ Public Class frmOptions
         Try
             'Setting Default value of popup frame width , height and the content to initial values i.
 
-            Me.frameWidthCombo.SelectedIndex() = 2
-            Me.popupHeightCombo.SelectedIndex() = 6
-            Me.popupWidthCombo.SelectedIndex() = 6
+            Me.frameWidthCombo.SelectedIndex = 2
+            Me.popupHeightCombo.SelectedIndex = 6
+            Me.popupWidthCombo.SelectedIndex = 6
             Dim doc1 As XmlDocument = New XmlDocument
             If System.IO.File.Exists(CUAppDATA & "\Zalmenia\csaddin.xml") Then
                 doc1.Load(CUAppDATA & "\Zalmenia\csaddin.xml")
